@@ -17,16 +17,16 @@ Public Class ExcelWork
     ''' as iLine, and stRoadType needs at least one element.
     ''' </summary>
     Sub NewExcelOpen()
-        Dim oApp As Microsoft.Office.Interop.Excel.Application = Nothing
-        Dim oBooks As Microsoft.Office.Interop.Excel.Workbooks = Nothing
-        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
-        Dim oSheets As Microsoft.Office.Interop.Excel.Sheets = Nothing
-        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
-        Dim oRng As Microsoft.Office.Interop.Excel.Range = Nothing
+        Dim oApp As Global.Microsoft.Office.Interop.Excel.Application = Nothing
+        Dim oBooks As Global.Microsoft.Office.Interop.Excel.Workbooks = Nothing
+        Dim oBook As Global.Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oSheets As Global.Microsoft.Office.Interop.Excel.Sheets = Nothing
+        Dim oSheet As Global.Microsoft.Office.Interop.Excel.Worksheet
+        Dim oRng As Global.Microsoft.Office.Interop.Excel.Range = Nothing
         Dim nRow As Integer
         Dim iBottomSrow As Integer
         Dim KeyRead As Integer
-        oApp = New Microsoft.Office.Interop.Excel.Application
+        oApp = New Global.Microsoft.Office.Interop.Excel.Application
         oApp.DisplayAlerts = True
         oBooks = oApp.Workbooks
         oBook = oBooks.Open(sPath)
@@ -42,7 +42,7 @@ Public Class ExcelWork
         '　Sheets.Cells(行,列)
 
         KeyRead = 0
-        For Each sheet As Microsoft.Office.Interop.Excel.Worksheet In oSheets
+        For Each sheet As Global.Microsoft.Office.Interop.Excel.Worksheet In oSheets
             If sheet.Name = "敷地境界（詳細）" Then
                 oSheet = oSheets.Item("敷地境界（詳細）")
                 oRng = oSheet.Cells
@@ -288,15 +288,15 @@ Public Class ExcelWork
     ''' cancelled, the workbook is closed without saving and the table is discarded.
     ''' </summary>
     Sub NewExcelNew()
-        Dim oApp As Microsoft.Office.Interop.Excel.Application = Nothing
-        Dim oBooks As Microsoft.Office.Interop.Excel.Workbooks = Nothing
-        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
-        Dim oSheets As Microsoft.Office.Interop.Excel.Sheets = Nothing
-        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
-        Dim oRng As Microsoft.Office.Interop.Excel.Range = Nothing
+        Dim oApp As Global.Microsoft.Office.Interop.Excel.Application = Nothing
+        Dim oBooks As Global.Microsoft.Office.Interop.Excel.Workbooks = Nothing
+        Dim oBook As Global.Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oSheets As Global.Microsoft.Office.Interop.Excel.Sheets = Nothing
+        Dim oSheet As Global.Microsoft.Office.Interop.Excel.Worksheet
+        Dim oRng As Global.Microsoft.Office.Interop.Excel.Range = Nothing
         Dim nRow As Integer
         Dim iBottomSrow As Integer
-        oApp = New Microsoft.Office.Interop.Excel.Application
+        oApp = New Global.Microsoft.Office.Interop.Excel.Application
         oApp.DisplayAlerts = True
         oBooks = oApp.Workbooks
         oBook = oBooks.Add
@@ -424,12 +424,12 @@ Public Class ExcelWork
     ''' </summary>
     Sub NewExcelRead()
         Dim nRow, nRowD As Integer
-        Dim oApp As Microsoft.Office.Interop.Excel.Application = Nothing
-        Dim oBooks As Microsoft.Office.Interop.Excel.Workbooks = Nothing
-        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
-        Dim oSheets As Microsoft.Office.Interop.Excel.Sheets = Nothing
-        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
-        Dim oRng As Microsoft.Office.Interop.Excel.Range = Nothing
+        Dim oApp As Global.Microsoft.Office.Interop.Excel.Application = Nothing
+        Dim oBooks As Global.Microsoft.Office.Interop.Excel.Workbooks = Nothing
+        Dim oBook As Global.Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oSheets As Global.Microsoft.Office.Interop.Excel.Sheets = Nothing
+        Dim oSheet As Global.Microsoft.Office.Interop.Excel.Worksheet = Nothing
+        Dim oRng As Global.Microsoft.Office.Interop.Excel.Range = Nothing
 
         Dim iLineMax As Integer
         Dim iSheetKey As Integer
@@ -438,7 +438,7 @@ Public Class ExcelWork
         Try
             '========================================================================================
             '初期設定(Excel取得)
-            oApp = New Microsoft.Office.Interop.Excel.Application
+            oApp = New Global.Microsoft.Office.Interop.Excel.Application
             oApp.DisplayAlerts = True
             oBooks = oApp.Workbooks
             oBook = oApp.Workbooks.Open(sPath)
@@ -459,10 +459,10 @@ Public Class ExcelWork
             iSheetKey = 0
             nRowA = 0
 
-            For Each sheet As Microsoft.Office.Interop.Excel.Worksheet In oBook.Worksheets
+            For Each sheet As Global.Microsoft.Office.Interop.Excel.Worksheet In oBook.Worksheets
                 If sheet.Name = "敷地境界（詳細）" Then
                     iSheetKey = 2
-                    oSheet = DirectCast(oSheets.Item("敷地境界（詳細）"), Microsoft.Office.Interop.Excel.Worksheet)
+                    oSheet = DirectCast(oSheets.Item("敷地境界（詳細）"), Global.Microsoft.Office.Interop.Excel.Worksheet)
                     oRng = oSheet.Cells
                     'Cellsコレクション
                     With oRng

@@ -1,0 +1,66 @@
+Imports System.IO
+
+''' <summary>
+''' Answers the modal message boxes the program shows: a WinForms timer, started before the call,
+''' ticks inside the box's own modal loop, records its caption and text, and closes it.
+''' </summary>
+Public Class MessageAnswer
+    Implements IDisposable
+
+    Public ReadOnly Texts As New List(Of String)
+    Private WithEvents Tick As New Timer With {.Interval = 100}
+
+    Public Sub New()
+        Tick.Start()
+    End Sub
+
+    Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+            If TypeOf f Is Form4 Then Continue For
+            Dim Body = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Texts.Add(f.Text & ":" & If(Body?.GetValue(f), ""))
+            f.Close()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Tick.Stop()
+        Tick.Dispose()
+    End Sub
+End Class
+
+Public Module Jwc
+
+    Public Const Header As String = "hq|hs 100 100 100 100 100 100 100 100 100 100 100 100 100 100 100 100|" &
+        "hcw 2 2.5 3 3.5 4 5 6 7 8 10|hch 2 2.5 3 3.5 4 5 6 7 8 10|lg0|ly0|lc1|lt1|cn5|#"
+
+    ''' <summary>
+    ''' Writes a jwc_temp.txt into a new folder, with the segments " x1 y1 x2 y2" after the
+    ''' header, and points the program at it.
+    ''' </summary>
+    Public Function WriteJwc(ParamArray Segments() As String) As String
+        Dim Folder = Path.Combine(Path.GetTempPath(), "jwc" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        sFilePathJ = Path.Combine(Folder, "jwc_temp.txt")
+        File.WriteAllLines(sFilePathJ, Header.Split("|"c).Concat(Segments.Select(Function(s) " " & s)))
+        Return sFilePathJ
+    End Function
+
+    ''' <summary>
+    ''' Starts the main window on the file, as Jw_cad does, answering the message boxes.
+    ''' </summary>
+    Public Function StartForm(Answer As MessageAnswer) As Form4
+        Dim f As New Form4
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>
+    ''' The records that follow the written header: everything after the first lt line.
+    ''' </summary>
+    Public Function Records() As String()
+        Return File.ReadAllLines(sFilePathJ)
+    End Function
+
+End Module
