@@ -7,14 +7,14 @@ Public Class Form4
 
     Private MyModelWork As New ModelWork
     Private MyTextWork As TextWork = MyModelWork.NewTextWork
-    Private MyPictureBoxDraw As PictureBoxDraw = MyModelWork.MyPictureBoxDraw
+    Friend MyPictureBoxDraw As PictureBoxDraw = MyModelWork.MyPictureBoxDraw
     Private MyExcelWork As New ExcelWork
 
     Private iLineP() As Line
     Private iBorderP() As Integer
     Private stRoadTypeP() As RoadType
 
-    Private PickCnt As Integer
+    Friend PickCnt As Integer
     Private DragPnt As System.Drawing.Point
 
     Private Sub Form4_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -346,9 +346,12 @@ Public Class Form4
 
 #Region "Excel"
     Private Sub ButtonExcelOut_Click(sender As Object, e As EventArgs) Handles ButtonExcelOut.Click
-        If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Return
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then ExcelOut(OpenFileDialog1.FileName)
+    End Sub
+
+    Friend Sub ExcelOut(FilePath As String)
         Restore()
-        MyExcelWork.sPath = OpenFileDialog1.FileName
+        MyExcelWork.sPath = FilePath
         MyExcelWork.NewExcelOpen()
     End Sub
 
@@ -358,8 +361,11 @@ Public Class Form4
     End Sub
 
     Private Sub ButtonExcelRead_Click(sender As Object, e As EventArgs) Handles ButtonExcelRead.Click
-        If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Return
-        MyExcelWork.sPath = OpenFileDialog1.FileName
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then ExcelRead(OpenFileDialog1.FileName)
+    End Sub
+
+    Friend Sub ExcelRead(FilePath As String)
+        MyExcelWork.sPath = FilePath
         KeyRead = 0
         Try
             MyExcelWork.NewExcelRead()

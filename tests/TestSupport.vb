@@ -64,3 +64,26 @@ Public Module Jwc
     End Function
 
 End Module
+
+Public Module Site
+
+    ''' <summary>
+    ''' A 20000 × 15000 site, clockwise, with a road 6 m wide below its bottom line.
+    ''' </summary>
+    Public ReadOnly RoadSite As String() = {"10000 10000 10000 25000", "10000 25000 30000 25000", "30000 25000 30000 10000",
+                                           "30000 10000 10000 10000", "0 4000 40000 4000"}
+
+    ''' <summary>
+    ''' Marks boundary line k (1-based) as a road whose far side runs through the two points,
+    ''' as if they had been picked in the view.
+    ''' </summary>
+    Public Sub MarkRoad(f As Form4, k As Integer, x1 As Double, y1 As Double, x2 As Double, y2 As Double)
+        ReDim stRoadPnt(1)
+        stRoadPnt(0).ptX = x1 : stRoadPnt(0).ptY = y1
+        stRoadPnt(1).ptX = x2 : stRoadPnt(1).ptY = y2
+        f.PickCnt = 2
+        f.NumericUpDownLine.Value = k
+        f.ButtonDouro.PerformClick()
+    End Sub
+
+End Module
