@@ -330,7 +330,7 @@ Public Class Form4
         If ClrFlg = 1 Then
             ClrStr = TextBoxClrStr.Text
             stPolylineIn = stVolPnt.Take(stVolPnt.Length - 1).ToArray()
-            stPolylineOt = Kinrin.Select(Function(l) l.stPoint).ToArray()
+            stPolylineOt = Kinrin.SelectMany(Function(l) {l.stPoint, l.enPoint}).Where(Function(p) p.ptX <> 0 Or p.ptY <> 0).Distinct().ToArray()
             ModelWork2.SolidMake()
             stTriAngleSum = {}
             For Each Range() As Point In {stRange1, stRange2}
