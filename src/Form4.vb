@@ -13,6 +13,7 @@ Public Class Form4
     Private iLineP() As Line
     Private iBorderP() As Integer
     Private stRoadTypeP() As RoadType
+    Private stVolPntP() As Point
 
     Friend PickCnt As Integer
     Private DragPnt As System.Drawing.Point
@@ -56,12 +57,14 @@ Public Class Form4
         iLineP = iLine.Clone()
         iBorderP = iBorder.Clone()
         stRoadTypeP = stRoadType.Clone()
+        stVolPntP = stVolPnt.Clone()
     End Sub
 
     Private Sub Restore()
         iLine = iLineP.Clone()
         iBorder = iBorderP.Clone()
         stRoadType = stRoadTypeP.Clone()
+        stVolPnt = stVolPntP.Clone()
         TotalCnt = UBound(stRoadType)
     End Sub
 

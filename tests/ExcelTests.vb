@@ -148,11 +148,13 @@ Public Class ExcelImportTests
         Using Answer As New MessageAnswer
             Using f = StartMarked(Answer)
                 Dim Lines = DirectCast(iLine.Clone(), Line()), Borders = DirectCast(iBorder.Clone(), Integer()), Roads = DirectCast(stRoadType.Clone(), RoadType())
+                Dim Outline = DirectCast(stVolPnt.Clone(), Point())
                 Assert.Throws(Of ArgumentException)(Sub() f.ExcelRead(Book(Nothing)))
                 Assert.Contains(Answer.Texts, Function(t) t.Contains("「敷地境界」シートが見つかりません"))
                 Assert.Equal(Lines, iLine)
                 Assert.Equal(Borders, iBorder)
                 Assert.Equal(Roads, stRoadType)
+                Assert.Equal(Outline, stVolPnt)
                 Assert.Equal(1, TotalCnt)
                 Assert.True(f.ButtonSokutei.Enabled)
             End Using
