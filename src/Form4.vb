@@ -96,13 +96,17 @@ Public Class Form4
     End Sub
 
 #Region "View"
-    Private Sub PictureBox1_MouseWheel(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseWheel
+    Private Sub PictureBox1_MouseWheel(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseWheel, MyBase.MouseWheel
         MyPictureBoxDraw.SizeChng(If(e.Delta > 0, 0.8!, 1.25!))
         ViewDraw()
     End Sub
 
+    Private Sub PictureBox1_MouseEnter(sender As Object, e As EventArgs) Handles PictureBox1.MouseEnter
+        ' A picture box takes no focus; with none on the panel the wheel reaches the window.
+        ActiveControl = Nothing
+    End Sub
+
     Private Sub PictureBox1_MouseDown(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseDown
-        PictureBox1.Focus()
         If e.Button = MouseButtons.Right Then
             DragPnt = e.Location
         ElseIf e.Button = MouseButtons.Left Then
