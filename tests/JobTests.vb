@@ -1,34 +1,15 @@
-Imports System.IO
-
 ''' <summary>
 ''' The jobs TextOut and AcadOut draw, run through the main window's buttons on a 20000 × 15000
 ''' site whose bottom line is a road.
 ''' </summary>
 Public Class JobTests
 
-    ''' <summary>
-    ''' Starts the window on RoadSite, marks the road with its far side at FarY, sets the options
-    ''' and presses the button; returns what AutoCAD printed (empty for Jw_cad output).
-    ''' </summary>
     Private Function RunJob(FarY As Double, Setup As Action(Of Form4), Button As Func(Of Form4, Button),
                             Optional Answer As MessageAnswer = Nothing, Optional Segments() As String = Nothing) As String
-        WriteJwc(If(Segments, RoadSite))
-        Dim Printed As New StringWriter
-        Dim Own = Answer Is Nothing
-        If Own Then Answer = New MessageAnswer
-        Dim Out = Console.Out
-        Try
-            Using f = StartForm(Answer)
-                MarkRoad(f, 4, 0, FarY, 40000, FarY)
-                Setup(f)
-                Console.SetOut(Printed)
-                Button(f).PerformClick()
-            End Using
-        Finally
-            Console.SetOut(Out)
-            If Own Then Answer.Dispose()
-        End Try
-        Return Printed.ToString()
+        Return Press(If(Segments, RoadSite), Sub(f)
+                                                 MarkRoad(f, 4, 0, FarY, 40000, FarY)
+                                                 Setup(f)
+                                             End Sub, Button, Answer)
     End Function
 
     <Fact>

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The jobs TextOut2 and AcadOut2 draw, on a 20000 × 15000 site with a corner cut and a road 6 m
 ''' wide below its bottom line.
@@ -10,24 +8,12 @@ Public Class SiteJobTests
                                                "30000 23000 30000 10000", "30000 10000 10000 10000", "0 4000 40000 4000"}
 
     Private Function RunJob(Setup As Action(Of Form4), Button As Func(Of Form4, Button)) As String
-        WriteJwc(CornerSite)
-        Dim Printed As New StringWriter
-        Dim Out = Console.Out
-        Using Answer As New MessageAnswer
-            Try
-                Using f = StartForm(Answer)
-                    MarkRoad(f, 5, 0, 4000, 40000, 4000)
-                    f.NumericUpDownLine.Value = 3
-                    f.ButtonSumikiri.PerformClick()
-                    Setup(f)
-                    Console.SetOut(Printed)
-                    Button(f).PerformClick()
-                End Using
-            Finally
-                Console.SetOut(Out)
-            End Try
-        End Using
-        Return Printed.ToString()
+        Return Press(CornerSite, Sub(f)
+                                     MarkRoad(f, 5, 0, 4000, 40000, 4000)
+                                     f.NumericUpDownLine.Value = 3
+                                     f.ButtonSumikiri.PerformClick()
+                                     Setup(f)
+                                 End Sub, Button)
     End Function
 
     <Fact>

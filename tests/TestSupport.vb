@@ -57,6 +57,30 @@ Public Module Jwc
     End Function
 
     ''' <summary>
+    ''' Starts the window on the segments, lets Prepare mark the site and set the options, and
+    ''' presses the job's button; returns what AutoCAD printed (empty for Jw_cad output).
+    ''' </summary>
+    Public Function Press(Segments() As String, Prepare As Action(Of Form4), Button As Func(Of Form4, Button),
+                          Optional Answer As MessageAnswer = Nothing) As String
+        WriteJwc(Segments)
+        Dim Printed As New IO.StringWriter
+        Dim Own = Answer Is Nothing
+        If Own Then Answer = New MessageAnswer
+        Dim Out = Console.Out
+        Try
+            Using f = StartForm(Answer)
+                Prepare(f)
+                Console.SetOut(Printed)
+                Button(f).PerformClick()
+            End Using
+        Finally
+            Console.SetOut(Out)
+            If Own Then Answer.Dispose()
+        End Try
+        Return Printed.ToString()
+    End Function
+
+    ''' <summary>
     ''' The records that follow the written header: everything after the first lt line.
     ''' </summary>
     Public Function Records() As String()
