@@ -1,6 +1,6 @@
 ' Stand-in for the VB run-time's GetObject when the path is left out, i.e. "attach to the running
 ' program of this class". This machine runs no such program (AutoCAD, a CAD system, is not here),
-' and its run-time's GetObject(, Class) always raises error 429.
+' and its run-time's GetObject(, Class) always fails ("Cannot create ActiveX component").
 '
 ' This is a Public Module in the global namespace. For an unqualified GetObject call in the
 ' program, the global namespace is searched before the project's Imports, so this function is
