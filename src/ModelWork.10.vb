@@ -694,8 +694,7 @@ Public Class PictureBoxDraw
             Next j
 
             '道路幅員のライン描画
-            For j = 0 To ReadLineNum
-                ' Uses the count from stRoadWideLine, so stRoadOppLine must be at least as long.
+            For j = 0 To UBound(stRoadOppLine)
                 rx = stRoadOppLine(j).stPoint.ptX '始点の座標…ＸＹ反転
                 ry = stRoadOppLine(j).stPoint.ptY * -1
                 rex = stRoadOppLine(j).enPoint.ptX '終点の座標…ＸＹ反転

@@ -613,6 +613,7 @@ Module ModelWork2
         LineCnt = 1
         Dim SansyaSUM As Double
         SansyaSUM = 0
+        OffSqr = 0
         ReDim OfSin(3)
         OfsMax = UBound(OfsLine4)
         ' SqareSum gets one slot per possible start edge. lnLstSum gets one row per start edge,

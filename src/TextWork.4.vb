@@ -215,11 +215,11 @@ Partial Public Class TextWork
                                         sArrayJ(i) = "ch " & sPnt_x1 & " " & sPnt_y1 & " " _
                                             & sPnt_x0 & " " & sPnt_y0 & " " & Chr(34) & strDstcName
                                         ReDim Preserve sArrayJ(i + 1)
-                                        i = UBound(sArrayJ)
-                                        sArrayJ(i) = "lt" & iCngLtType
-                                        ReDim Preserve sArrayJ(i + 1)
                                     End If
                                 End If
+                                i = UBound(sArrayJ)
+                                sArrayJ(i) = "lt" & iCngLtType
+                                ReDim Preserve sArrayJ(i + 1)
                             End If
                             If bRikauDstncWrite = True Then
                                 i = UBound(sArrayJ)
