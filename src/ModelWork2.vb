@@ -353,7 +353,7 @@ Module ModelWork2
         ' An offset edge is blanked to zeros when its unit direction differs from its source edge
         ' by 0.01 or more in x or y, as happens when it came out reversed. The test compares the
         ' vectors from AxisToVectorC after VectorToUnitC.
-        For J = 1 To OfsMax
+        For J = 1 To OfsMax + 1
             stCptX = OfsLine4(J - 1).stPoint.ptX
             stCptY = OfsLine4(J - 1).stPoint.ptY
             enCptX = OfsLine4(J - 1).enPoint.ptX

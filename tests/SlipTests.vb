@@ -53,6 +53,23 @@ Public Class SlipTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A flag lot 10 m deep whose last line is the 2 m end of its pole: a 6 m setback leaves
+    ''' nothing, whichever line comes last.
+    ''' </summary>
+    <Fact>
+    Public Sub SetbackChecksTheLastOffsetLineForReversal()
+        WriteJwc("19000 10000 19000 15000", "19000 15000 10000 15000", "10000 15000 10000 25000", "10000 25000 30000 25000",
+                 "30000 25000 30000 15000", "30000 15000 21000 15000", "21000 15000 21000 10000", "21000 10000 19000 10000")
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                f.TextBoxSetBckDst.Text = "6000"
+                f.ButtonSetback.PerformClick()
+            End Using
+        End Using
+        Assert.DoesNotContain(Records(), Function(r) r.Split(" "c).Length = 4 AndAlso r.Split(" "c).All(AddressOf IsNumeric))
+    End Sub
+
     <Fact>
     Public Sub SetbackLinesKeepTheirLineTypeAfterAShortOne()
         WriteJwc("10000 10000 10000 25000", "10000 25000 28500 25000", "28500 25000 28500 23500",
