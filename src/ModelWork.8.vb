@@ -1720,6 +1720,8 @@ Partial Public Class ModelWork
                         stLineEM5(cnt).enPoint.ptX = stLineE5(cnt).enPoint.ptX
                         stLineEM5(cnt).enPoint.ptY = stLineE5(cnt).enPoint.ptY
                     Next
+                Else
+                    stLineEM5 = Nothing
                 End If
             End If
 
@@ -1790,7 +1792,7 @@ Partial Public Class ModelWork
                 enPntX = stLineE3(ix).enPoint.ptX
                 enPntY = stLineE3(ix).enPoint.ptY
 
-                If (MyCal.JdgPntInPoly(stPntX, stPntY) = True And MyCal.JdgPntInPoly(enPntX, enPntY) = True) Or d = 13 Then
+                If (MyCal.JdgPntInPoly(stPntX, stPntY) = True And MyCal.JdgPntInPoly(enPntX, enPntY) = True) Then
 
                     stLineER3(d).stPoint.ptX = stPntX
                     stLineER3(d).stPoint.ptY = stPntY

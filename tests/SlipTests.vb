@@ -70,6 +70,47 @@ Public Class SlipTests
         Assert.DoesNotContain(Records(), Function(r) r.Split(" "c).Length = 4 AndAlso r.Split(" "c).All(AddressOf IsNumeric))
     End Sub
 
+    ''' <summary>
+    ''' A 14-line site with three teeth and an 8 m road below: the 3 m lines beside the two road
+    ''' connectors (the 14th and the 16th 3 m line) are both cut at the site.
+    ''' </summary>
+    <Fact>
+    Public Sub FireLinesAreAllClippedToTheSite()
+        WriteJwc("10000 10000 10000 30000", "10000 30000 20000 30000", "20000 30000 20000 36000", "20000 36000 30000 36000",
+                 "30000 36000 30000 30000", "30000 30000 40000 30000", "40000 30000 40000 36000", "40000 36000 50000 36000",
+                 "50000 36000 50000 30000", "50000 30000 60000 30000", "60000 30000 60000 36000", "60000 36000 70000 36000",
+                 "70000 36000 70000 10000", "70000 10000 10000 10000")
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                MarkRoad(f, 14, 0, 2000, 80000, 2000)
+                f.ButtonEnsyou.PerformClick()
+            End Using
+        End Using
+        Dim Recs = Records()
+        Assert.Contains("13000 10000 13000 10000", Recs)
+        Assert.Contains("67000 10000 67000 10000", Recs)
+        Assert.DoesNotContain("67000 10000 67000 9000", Recs)
+    End Sub
+
+    ''' <summary>
+    ''' Two lots joined by a 6 m neck: the best rotation has 3 m lines only, so no 5 m lines of
+    ''' an earlier rotation are drawn, and the warning is shown.
+    ''' </summary>
+    <Fact>
+    Public Sub FireLinesTakeNo5mSetFromAnOlderRotation()
+        WriteJwc("35000 20000 35000 26000", "35000 26000 46000 26000", "46000 26000 46000 10000", "46000 10000 35000 10000",
+                 "35000 10000 35000 14000", "35000 14000 26000 14000", "26000 14000 26000 10000", "26000 10000 10000 10000",
+                 "10000 10000 10000 27000", "10000 27000 26000 27000", "26000 27000 26000 20000", "26000 20000 35000 20000")
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                f.ButtonEnsyou.PerformClick()
+            End Using
+            Assert.Contains("13000 13000 13000 24000", Records())
+            Assert.DoesNotContain("41000 21000 41000 15000", Records())
+            Assert.Contains(Answer.Texts, Function(t) t.Contains("5ｍ延焼線を描画できません"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SetbackLinesKeepTheirLineTypeAfterAShortOne()
         WriteJwc("10000 10000 10000 25000", "10000 25000 28500 25000", "28500 25000 28500 23500",
