@@ -1,0 +1,130 @@
+Imports System.IO
+
+''' <summary>
+''' Issue 8: slips seen to give a wrong result, each run through the main window's job.
+''' </summary>
+Public Class SlipTests
+
+    ''' <summary>Runs the job with standard output caught (the AutoCAD stand-in prints there).</summary>
+    Private Function AcadLines(Job As Action) As String()
+        Dim Saved = Console.Out
+        Dim Caught As New StringWriter
+        Console.SetOut(Caught)
+        Try
+            Job()
+        Finally
+            Console.SetOut(Saved)
+        End Try
+        Return Caught.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.TrimEnd(vbCr)).ToArray()
+    End Function
+
+    ''' <summary>The line type in force where the record is written.</summary>
+    Private Function LtAt(Recs() As String, Rec As String) As String
+        Return Recs.Take(Array.IndexOf(Recs, Rec)).Last(Function(r) r.StartsWith("lt"))
+    End Function
+
+    <Fact>
+    Public Sub RoadWidthsShownAfterAcadMeasurementLines()
+        WriteJwc(RoadSite)
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                MarkRoad(f, 4, 0, 4000, 40000, 4000)
+                f.RadioButtonAcad.Checked = True
+                f.PictureBox1.Image = Nothing
+                Dim Out = AcadLines(Sub() f.ButtonSokutei.PerformClick())
+                Assert.Contains("LINE 30000,2000 -> 10000,2000 lt=ByLayer", Out)
+                Assert.NotNull(f.PictureBox1.Image)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SteppedSetbackStopsWhenTheRingsVanish()
+        WriteJwc(RoadSite)
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                f.CheckBoxSetBckRpt.Checked = True
+                f.TextBoxStbckRptDst.Text = "1000"
+                f.ButtonSetback.PerformClick()
+            End Using
+            Assert.Contains("17000 18000 23000 18000", Records())
+            Assert.Equal(8000, SetBckDst)
+            Assert.Contains("エラー:有効な領域を算出できません。", Answer.Texts)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A flag lot 10 m deep whose last line is the 2 m end of its pole: a 6 m setback leaves
+    ''' nothing, whichever line comes last.
+    ''' </summary>
+    <Fact>
+    Public Sub SetbackChecksTheLastOffsetLineForReversal()
+        WriteJwc("19000 10000 19000 15000", "19000 15000 10000 15000", "10000 15000 10000 25000", "10000 25000 30000 25000",
+                 "30000 25000 30000 15000", "30000 15000 21000 15000", "21000 15000 21000 10000", "21000 10000 19000 10000")
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                f.TextBoxSetBckDst.Text = "6000"
+                f.ButtonSetback.PerformClick()
+            End Using
+        End Using
+        Assert.DoesNotContain(Records(), Function(r) r.Split(" "c).Length = 4 AndAlso r.Split(" "c).All(AddressOf IsNumeric))
+    End Sub
+
+    ''' <summary>
+    ''' A 14-line site with three teeth and an 8 m road below: the 3 m lines beside the two road
+    ''' connectors (the 14th and the 16th 3 m line) are both cut at the site.
+    ''' </summary>
+    <Fact>
+    Public Sub FireLinesAreAllClippedToTheSite()
+        WriteJwc("10000 10000 10000 30000", "10000 30000 20000 30000", "20000 30000 20000 36000", "20000 36000 30000 36000",
+                 "30000 36000 30000 30000", "30000 30000 40000 30000", "40000 30000 40000 36000", "40000 36000 50000 36000",
+                 "50000 36000 50000 30000", "50000 30000 60000 30000", "60000 30000 60000 36000", "60000 36000 70000 36000",
+                 "70000 36000 70000 10000", "70000 10000 10000 10000")
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                MarkRoad(f, 14, 0, 2000, 80000, 2000)
+                f.ButtonEnsyou.PerformClick()
+            End Using
+        End Using
+        Dim Recs = Records()
+        Assert.Contains("13000 10000 13000 10000", Recs)
+        Assert.Contains("67000 10000 67000 10000", Recs)
+        Assert.DoesNotContain("67000 10000 67000 9000", Recs)
+    End Sub
+
+    ''' <summary>
+    ''' Two lots joined by a 6 m neck: the best rotation has 3 m lines only, so no 5 m lines of
+    ''' an earlier rotation are drawn, and the warning is shown.
+    ''' </summary>
+    <Fact>
+    Public Sub FireLinesTakeNo5mSetFromAnOlderRotation()
+        WriteJwc("35000 20000 35000 26000", "35000 26000 46000 26000", "46000 26000 46000 10000", "46000 10000 35000 10000",
+                 "35000 10000 35000 14000", "35000 14000 26000 14000", "26000 14000 26000 10000", "26000 10000 10000 10000",
+                 "10000 10000 10000 27000", "10000 27000 26000 27000", "26000 27000 26000 20000", "26000 20000 35000 20000")
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                f.ButtonEnsyou.PerformClick()
+            End Using
+            Assert.Contains("13000 13000 13000 24000", Records())
+            Assert.DoesNotContain("41000 21000 41000 15000", Records())
+            Assert.Contains(Answer.Texts, Function(t) t.Contains("5ｍ延焼線を描画できません"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SetbackLinesKeepTheirLineTypeAfterAShortOne()
+        WriteJwc("10000 10000 10000 25000", "10000 25000 28500 25000", "28500 25000 28500 23500",
+                 "28500 23500 30000 23500", "30000 23500 30000 10000", "30000 10000 10000 10000")
+        File.WriteAllLines(sFilePathJ, File.ReadAllLines(sFilePathJ).Select(Function(l) If(l = "lt1", "lt2", l)))
+        Using Answer As New MessageAnswer
+            Using f = StartForm(Answer)
+                f.CheckBoxRikauLine.Checked = True
+                f.ButtonSetback.PerformClick()
+            End Using
+        End Using
+        Dim Recs = Records()
+        Assert.Equal("lt2", LtAt(Recs, "11000 24000 27500 24000"))
+        Assert.Equal("lt2", LtAt(Recs, "29000 22500 29000 11000"))
+    End Sub
+
+End Class
