@@ -209,6 +209,8 @@ Public Class Form4
     ''' </summary>
     Private Sub JobOutput(Out2 As Boolean)
         If RadioButtonAcad.Checked Then
+            ' AutoCAD output sets the text metrics for itself; a later Jw_cad output needs those read.
+            Dim JwScale = iScale, JwW = siTxtTypeW, JwH = siTxtTypeH
             If Out2 Then
                 MyTextWork.AcadOut2()
                 ViewDraw()
@@ -216,6 +218,7 @@ Public Class Form4
                 MyTextWork.AcadOut()
                 ViewDraw(If(TotalCnt > -1, 4, 0))
             End If
+            iScale = JwScale : siTxtTypeW = JwW : siTxtTypeH = JwH
         Else
             If Out2 Then MyTextWork.TextOut2() Else MyTextWork.TextOut(0)
             Close()
@@ -318,7 +321,6 @@ Public Class Form4
         If bSetBckRpt Then
             StbckRptDst = Val(TextBoxStbckRptDst.Text)
             AreaSum = Math.Abs(ChckWork.AreaCal(iLine)) / 1000000
-            OffSqr = 0
         Else
             SetBckDst = Val(TextBoxSetBckDst.Text)
             ModelWork2.OffsetMake()

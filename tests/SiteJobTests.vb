@@ -82,6 +82,17 @@ Public Class SiteJobTests
     End Sub
 
     <Fact>
+    Public Sub JwOutputAfterAutoCADKeepsTheJwTextSizes()
+        RunJob(Sub(f)
+                   f.CheckBoxSiteSum.Checked = True
+                   f.RadioButtonAcad.Checked = True
+                   f.ButtonKinrin.PerformClick()
+                   f.RadioButtonJw.Checked = True
+               End Sub, Function(f) f.ButtonSetback)
+        Assert.Contains("ch 19800 18600 0 0 ""敷地面積：298.00㎡ ", Records())
+    End Sub
+
+    <Fact>
     Public Sub NeighbourRangeInAutoCAD()
         Dim Printed = RunJob(Sub(f) f.RadioButtonAcad.Checked = True, Function(f) f.ButtonKinrin)
         Assert.Contains("LINE 30000,5000 -> 10000,5000", Printed)
