@@ -7,13 +7,13 @@ Public Class SiteJobTests
     Private ReadOnly CornerSite As String() = {"10000 10000 10000 25000", "10000 25000 28000 25000", "28000 25000 30000 23000",
                                                "30000 23000 30000 10000", "30000 10000 10000 10000", "0 4000 40000 4000"}
 
-    Private Function RunJob(Setup As Action(Of Form4), Button As Func(Of Form4, Button)) As String
+    Private Function RunJob(Setup As Action(Of Form4), Button As Func(Of Form4, Button), Optional Answer As MessageAnswer = Nothing) As String
         Return Press(CornerSite, Sub(f)
                                      MarkRoad(f, 5, 0, 4000, 40000, 4000)
                                      f.NumericUpDownLine.Value = 3
                                      f.ButtonSumikiri.PerformClick()
                                      Setup(f)
-                                 End Sub, Button)
+                                 End Sub, Button, Answer)
     End Function
 
     <Fact>
@@ -32,10 +32,15 @@ Public Class SiteJobTests
 
     <Fact>
     Public Sub WallSetbackStepped()
-        RunJob(Sub(f)
-                   f.CheckBoxSetBckRpt.Checked = True
-                   f.CheckBoxRikauLine.Checked = True
-               End Sub, Function(f) f.ButtonSetback)
+        Using Answer As New MessageAnswer
+            RunJob(Sub(f)
+                       f.CheckBoxSetBckRpt.Checked = True
+                       f.CheckBoxRikauLine.Checked = True
+                   End Sub, Function(f) f.ButtonSetback, Answer)
+            ' The rings stop at 8 m, the first distance that leaves no ring.
+            Assert.Equal(8000, SetBckDst)
+            Assert.Contains("エラー:有効な領域を算出できません。", Answer.Texts)
+        End Using
         Dim r = Records()
         For d As Integer = 1 To 7
             Assert.Contains($"{29000 - d * 1000 + 1000} {10000 + d * 1000} {10000 + d * 1000} {10000 + d * 1000}", r)

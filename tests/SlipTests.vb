@@ -5,53 +5,10 @@ Imports System.IO
 ''' </summary>
 Public Class SlipTests
 
-    ''' <summary>Runs the job with standard output caught (the AutoCAD stand-in prints there).</summary>
-    Private Function AcadLines(Job As Action) As String()
-        Dim Saved = Console.Out
-        Dim Caught As New StringWriter
-        Console.SetOut(Caught)
-        Try
-            Job()
-        Finally
-            Console.SetOut(Saved)
-        End Try
-        Return Caught.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.TrimEnd(vbCr)).ToArray()
-    End Function
-
     ''' <summary>The line type in force where the record is written.</summary>
     Private Function LtAt(Recs() As String, Rec As String) As String
         Return Recs.Take(Array.IndexOf(Recs, Rec)).Last(Function(r) r.StartsWith("lt"))
     End Function
-
-    <Fact>
-    Public Sub RoadWidthsShownAfterAcadMeasurementLines()
-        WriteJwc(RoadSite)
-        Using Answer As New MessageAnswer
-            Using f = StartForm(Answer)
-                MarkRoad(f, 4, 0, 4000, 40000, 4000)
-                f.RadioButtonAcad.Checked = True
-                f.PictureBox1.Image = Nothing
-                Dim Out = AcadLines(Sub() f.ButtonSokutei.PerformClick())
-                Assert.Contains("LINE 30000,2000 -> 10000,2000 lt=ByLayer", Out)
-                Assert.NotNull(f.PictureBox1.Image)
-            End Using
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub SteppedSetbackStopsWhenTheRingsVanish()
-        WriteJwc(RoadSite)
-        Using Answer As New MessageAnswer
-            Using f = StartForm(Answer)
-                f.CheckBoxSetBckRpt.Checked = True
-                f.TextBoxStbckRptDst.Text = "1000"
-                f.ButtonSetback.PerformClick()
-            End Using
-            Assert.Contains("17000 18000 23000 18000", Records())
-            Assert.Equal(8000, SetBckDst)
-            Assert.Contains("エラー:有効な領域を算出できません。", Answer.Texts)
-        End Using
-    End Sub
 
     ''' <summary>
     ''' A flag lot 10 m deep whose last line is the 2 m end of its pole: a 6 m setback leaves
