@@ -16,14 +16,9 @@ Public Class SlipTests
     ''' </summary>
     <Fact>
     Public Sub SetbackChecksTheLastOffsetLineForReversal()
-        WriteJwc("19000 10000 19000 15000", "19000 15000 10000 15000", "10000 15000 10000 25000", "10000 25000 30000 25000",
-                 "30000 25000 30000 15000", "30000 15000 21000 15000", "21000 15000 21000 10000", "21000 10000 19000 10000")
-        Using Answer As New MessageAnswer
-            Using f = StartForm(Answer)
-                f.TextBoxSetBckDst.Text = "6000"
-                f.ButtonSetback.PerformClick()
-            End Using
-        End Using
+        Press({"19000 10000 19000 15000", "19000 15000 10000 15000", "10000 15000 10000 25000", "10000 25000 30000 25000",
+               "30000 25000 30000 15000", "30000 15000 21000 15000", "21000 15000 21000 10000", "21000 10000 19000 10000"},
+              Sub(f) f.TextBoxSetBckDst.Text = "6000", Function(f) f.ButtonSetback)
         Assert.DoesNotContain(Records(), Function(r) r.Split(" "c).Length = 4 AndAlso r.Split(" "c).All(AddressOf IsNumeric))
     End Sub
 
@@ -33,16 +28,11 @@ Public Class SlipTests
     ''' </summary>
     <Fact>
     Public Sub FireLinesAreAllClippedToTheSite()
-        WriteJwc("10000 10000 10000 30000", "10000 30000 20000 30000", "20000 30000 20000 36000", "20000 36000 30000 36000",
-                 "30000 36000 30000 30000", "30000 30000 40000 30000", "40000 30000 40000 36000", "40000 36000 50000 36000",
-                 "50000 36000 50000 30000", "50000 30000 60000 30000", "60000 30000 60000 36000", "60000 36000 70000 36000",
-                 "70000 36000 70000 10000", "70000 10000 10000 10000")
-        Using Answer As New MessageAnswer
-            Using f = StartForm(Answer)
-                MarkRoad(f, 14, 0, 2000, 80000, 2000)
-                f.ButtonEnsyou.PerformClick()
-            End Using
-        End Using
+        Press({"10000 10000 10000 30000", "10000 30000 20000 30000", "20000 30000 20000 36000", "20000 36000 30000 36000",
+               "30000 36000 30000 30000", "30000 30000 40000 30000", "40000 30000 40000 36000", "40000 36000 50000 36000",
+               "50000 36000 50000 30000", "50000 30000 60000 30000", "60000 30000 60000 36000", "60000 36000 70000 36000",
+               "70000 36000 70000 10000", "70000 10000 10000 10000"},
+              Sub(f) MarkRoad(f, 14, 0, 2000, 80000, 2000), Function(f) f.ButtonEnsyou)
         Dim Recs = Records()
         Assert.Contains("13000 10000 13000 10000", Recs)
         Assert.Contains("67000 10000 67000 10000", Recs)
@@ -55,13 +45,12 @@ Public Class SlipTests
     ''' </summary>
     <Fact>
     Public Sub FireLinesTakeNo5mSetFromAnOlderRotation()
-        WriteJwc("35000 20000 35000 26000", "35000 26000 46000 26000", "46000 26000 46000 10000", "46000 10000 35000 10000",
-                 "35000 10000 35000 14000", "35000 14000 26000 14000", "26000 14000 26000 10000", "26000 10000 10000 10000",
-                 "10000 10000 10000 27000", "10000 27000 26000 27000", "26000 27000 26000 20000", "26000 20000 35000 20000")
         Using Answer As New MessageAnswer
-            Using f = StartForm(Answer)
-                f.ButtonEnsyou.PerformClick()
-            End Using
+            Press({"35000 20000 35000 26000", "35000 26000 46000 26000", "46000 26000 46000 10000", "46000 10000 35000 10000",
+                   "35000 10000 35000 14000", "35000 14000 26000 14000", "26000 14000 26000 10000", "26000 10000 10000 10000",
+                   "10000 10000 10000 27000", "10000 27000 26000 27000", "26000 27000 26000 20000", "26000 20000 35000 20000"},
+                  Sub(f)
+                  End Sub, Function(f) f.ButtonEnsyou, Answer)
             Assert.Contains("13000 13000 13000 24000", Records())
             Assert.DoesNotContain("41000 21000 41000 15000", Records())
             Assert.Contains(Answer.Texts, Function(t) t.Contains("5ｍ延焼線を描画できません"))
