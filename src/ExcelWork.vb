@@ -400,15 +400,15 @@ Public Class ExcelWork
             Next
         End With
 
-        ' The sheet and range are no longer used here, so they are released before the dialog; the
-        ' workbook stays open for SaveAs.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
-
         If Form4.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
             oBook.SaveAs(Form4.SaveFileDialog1.FileName)
         End If
+
+        ' The workbook is saved before the first release; the sheet and range are released before
+        ' the workbook is closed.
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
         oBook.Close(False)
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oBook)
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oBooks)

@@ -354,6 +354,9 @@ Public Class Form4
 #End Region
 
 #Region "Excel"
+    ' Each Excel routine releases its objects after its work is done; on this machine
+    ' ReleaseComObject refuses the Excel stand-in's objects, which are no COM objects, so that one
+    ' exception is let go.
     Private Sub ButtonExcelOut_Click(sender As Object, e As EventArgs) Handles ButtonExcelOut.Click
         If OpenFileDialog1.ShowDialog() = DialogResult.OK Then ExcelOut(OpenFileDialog1.FileName)
     End Sub
@@ -361,12 +364,18 @@ Public Class Form4
     Friend Sub ExcelOut(FilePath As String)
         Restore()
         MyExcelWork.sPath = FilePath
-        MyExcelWork.NewExcelOpen()
+        Try
+            MyExcelWork.NewExcelOpen()
+        Catch ex As ArgumentException When ex.TargetSite.Name = "ReleaseComObject"
+        End Try
     End Sub
 
     Private Sub ButtonExcelNew_Click(sender As Object, e As EventArgs) Handles ButtonExcelNew.Click
         Restore()
-        MyExcelWork.NewExcelNew()
+        Try
+            MyExcelWork.NewExcelNew()
+        Catch ex As ArgumentException When ex.TargetSite.Name = "ReleaseComObject"
+        End Try
     End Sub
 
     Private Sub ButtonExcelRead_Click(sender As Object, e As EventArgs) Handles ButtonExcelRead.Click
@@ -378,8 +387,8 @@ Public Class Form4
         KeyRead = 0
         Try
             MyExcelWork.NewExcelRead()
+        Catch ex As ArgumentException When ex.TargetSite.Name = "ReleaseComObject"
         Finally
-            ' On this machine NewExcelRead ends in ReleaseComObject's exception after its work.
             If KeyRead = 1 Then KeepPristine()
             If iLineP IsNot Nothing Then Restore()
             JobsEnable()

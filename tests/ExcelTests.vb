@@ -2,9 +2,8 @@ Imports System.IO
 Imports ClosedXML.Excel
 
 ''' <summary>
-''' Issue 4: the site table to and from Excel through the main window (ExcelOut, ExcelRead) and
-''' ExcelWork.NewExcelNew. On this machine each Excel routine ends in ReleaseComObject's
-''' ArgumentException after its work, so the tests expect it and then look at the workbook or arrays.
+''' The site table to and from Excel through the main window's Excel jobs (書出, 新規, 読込); the
+''' window stays open after each.
 ''' </summary>
 Friend Module ExcelSite
 
@@ -87,34 +86,38 @@ Public Class ExcelExportTests
         Using Answer As New MessageAnswer
             Using f = StartMarked(Answer)
                 Dim p = Book(OldRows)
-                Assert.Throws(Of ArgumentException)(Sub() f.ExcelOut(p))
+                f.ExcelOut(p)
                 Assert.Contains("確認:書き出しが完了しました。", Answer.Texts)
                 Using wb As New XLWorkbook(p)
                     Assert.Equal(2, wb.Worksheets.Count)
                     Assert.Equal("keep", wb.Worksheet("Other").Cell(1, 1).GetString())
-                    Dim ws = wb.Worksheet(Sheet)
-                    Assert.Equal("No.|敷地境界線|隅切|反対側道路|No.|始点|終点|始点|終点|X座標|Y座標|X座標|Y座標|X座標|Y座標|X座標|Y座標",
-                                 String.Join("|", "A1 B1 F1 G1 K1 B2 D2 G2 I2 B3 C3 D3 E3 G3 H3 I3 J3".Split(" "c).Select(Function(a) ws.Cell(a).GetString())))
-                    Assert.Equal({"A1:A3", "B1:E1", "B2:C2", "D2:E2", "F1:F3", "G1:J1", "G2:H2", "I2:J2", "K1:K3"},
-                                 ws.MergedRanges.Select(Function(m) m.RangeAddress.ToStringRelative()).OrderBy(Function(a) a, StringComparer.Ordinal))
-                    Assert.Equal(Table, Enumerable.Range(4, 5).Select(Function(r) Row(ws, r)))
-                    Assert.All(Enumerable.Range(9, 10), Sub(r) Assert.Equal("|||||||||||", Row(ws, r)))
+                    AssertTable(wb.Worksheet(Sheet))
                 End Using
             End Using
         End Using
     End Sub
 
     <Fact>
-    Public Sub NewWorkbookBuildsTheTableUpToTheRelease()
+    Public Sub NewWorkbookHoldsTheTable()
         Using Answer As New MessageAnswer
             Using f = StartMarked(Answer)
-                Dim ew As New ExcelWork
-                Dim ex = Assert.Throws(Of ArgumentException)(Sub() ew.NewExcelNew())
-                Dim Trace As New Diagnostics.StackTrace(ex)
-                Assert.Equal("ReleaseComObject", Trace.GetFrame(0).GetMethod().Name)
-                Assert.Equal("NewExcelNew", Trace.GetFrame(1).GetMethod().Name)
+                Answer.FileName = Path.Combine(Path.GetDirectoryName(sFilePathJ), "new.xlsx")
+                f.ButtonExcelNew.PerformClick()
+                Using wb As New XLWorkbook(Answer.FileName)
+                    AssertTable(wb.Worksheet(Sheet))
+                End Using
             End Using
         End Using
+    End Sub
+
+    ''' <summary>The headers, their merges and the marked site's rows, with nothing below.</summary>
+    Private Sub AssertTable(ws As IXLWorksheet)
+        Assert.Equal("No.|敷地境界線|隅切|反対側道路|No.|始点|終点|始点|終点|X座標|Y座標|X座標|Y座標|X座標|Y座標|X座標|Y座標",
+                     String.Join("|", "A1 B1 F1 G1 K1 B2 D2 G2 I2 B3 C3 D3 E3 G3 H3 I3 J3".Split(" "c).Select(Function(a) ws.Cell(a).GetString())))
+        Assert.Equal({"A1:A3", "B1:E1", "B2:C2", "D2:E2", "F1:F3", "G1:J1", "G2:H2", "I2:J2", "K1:K3"},
+                     ws.MergedRanges.Select(Function(m) m.RangeAddress.ToStringRelative()).OrderBy(Function(a) a, StringComparer.Ordinal))
+        Assert.Equal(Table, Enumerable.Range(4, 5).Select(Function(r) Row(ws, r)))
+        Assert.All(Enumerable.Range(9, 10), Sub(r) Assert.Equal("|||||||||||", Row(ws, r)))
     End Sub
 
 End Class
@@ -128,7 +131,7 @@ Public Class ExcelImportTests
             Using f = StartForm(Answer)
                 Assert.False(f.ButtonSokutei.Enabled)
                 Dim p = Book(Table)
-                Assert.Throws(Of ArgumentException)(Sub() f.ExcelRead(p))
+                f.ExcelRead(p)
                 Assert.Contains("確認:読み込みが完了しました。", Answer.Texts)
                 Assert.Equal(Table.Select(Function(r) String.Join("|", r.Split("|"c).Skip(1).Take(4))),
                              iLine.Select(Function(l) $"{l.stPoint.ptX}|{l.stPoint.ptY}|{l.enPoint.ptX}|{l.enPoint.ptY}"))
@@ -149,7 +152,7 @@ Public Class ExcelImportTests
             Using f = StartMarked(Answer)
                 Dim Lines = DirectCast(iLine.Clone(), Line()), Borders = DirectCast(iBorder.Clone(), Integer()), Roads = DirectCast(stRoadType.Clone(), RoadType())
                 Dim Outline = DirectCast(stVolPnt.Clone(), Point())
-                Assert.Throws(Of ArgumentException)(Sub() f.ExcelRead(Book(Nothing)))
+                f.ExcelRead(Book(Nothing))
                 Assert.Contains(Answer.Texts, Function(t) t.Contains("「敷地境界」シートが見つかりません"))
                 Assert.Equal(Lines, iLine)
                 Assert.Equal(Borders, iBorder)

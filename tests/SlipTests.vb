@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' Issue 8: slips seen to give a wrong result, each run through the main window's job.
+''' Slips seen to give a wrong result, each run through the main window's job.
 ''' </summary>
 Public Class SlipTests
 

@@ -2,12 +2,14 @@ Imports System.IO
 
 ''' <summary>
 ''' Answers the modal message boxes the program shows: a WinForms timer, started before the call,
-''' ticks inside the box's own modal loop, records its caption and text, and closes it.
+''' ticks inside the box's own modal loop, records its caption and text, and closes it. A file
+''' dialog gets FileName typed into its name box and is accepted, when FileName is set.
 ''' </summary>
 Public Class MessageAnswer
     Implements IDisposable
 
     Public ReadOnly Texts As New List(Of String)
+    Public FileName As String
     Private WithEvents Tick As New Timer With {.Interval = 100}
 
     Public Sub New()
@@ -19,7 +21,13 @@ Public Class MessageAnswer
             If TypeOf f Is Form4 Then Continue For
             Dim Body = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Texts.Add(f.Text & ":" & If(Body?.GetValue(f), ""))
-            f.Close()
+            Dim NameBox = f.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+            If FileName IsNot Nothing AndAlso NameBox IsNot Nothing AndAlso f.AcceptButton IsNot Nothing Then
+                NameBox.Text = FileName
+                DirectCast(f.AcceptButton, Button).PerformClick()
+            Else
+                f.Close()
+            End If
         Next
     End Sub
 
