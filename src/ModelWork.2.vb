@@ -95,11 +95,11 @@ Partial Public Class ModelWork
                 Exit For
             End If
             kk2 = 0
-            sx1 = stLineC2(i).stPoint.ptX
-            sy1 = stLineC2(i).stPoint.ptY
+            sx1 = llineC(i).stPoint.ptX
+            sy1 = llineC(i).stPoint.ptY
             sx2 = stLineC2(i).enPoint.ptX
             sy2 = stLineC2(i).enPoint.ptY
-            stLine2(e) = stLineC2(i)
+            stLine2(e) = llineC(i)
             ' iLine3 and dLoadWide3 follow the same pick as stLine2, so index e of all three
             ' arrays refers to the same boundary segment. Keep them in step.
             iLine3(e) = iLine2(i)
@@ -147,8 +147,8 @@ Partial Public Class ModelWork
 
                 stLine2(e).enPoint.ptX = sx21 '交点1にPtを登録する＊＊＊＊＊
                 stLine2(e).enPoint.ptY = sy21
-                ' Later searches see the target segment starting at the crossing, not at its old
-                ' start.
+                ' The target segment is recorded, and seen by later searches, as starting at the
+                ' crossing, not at its old start.
                 llineC(kk2 + i).stPoint.ptX = sx21
                 llineC(kk2 + i).stPoint.ptY = sy21
             End If

@@ -57,6 +57,21 @@ Public Class SlipTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' An L-shaped site with a slanting road in its inner corner: the road's deemed line crosses
+    ''' the side of the lower part and is drawn from that crossing on.
+    ''' </summary>
+    <Fact>
+    Public Sub DeemedLineStartsWhereItCrossesAnEarlierLine()
+        Press({"10000 10000 10000 25000", "10000 25000 30000 25000", "30000 25000 30000 5000", "30000 5000 22000 5000",
+               "22000 5000 22000 10000", "22000 10000 10000 10000", "23000 3300 0 1000"},
+              Sub(f)
+                  MarkRoad(f, 6, 23000, 3300, 0, 1000)
+                  f.CheckBoxMinashiLine.Checked = True
+              End Sub, Function(f) f.ButtonSokutei)
+        Assert.Contains(Records(), Function(r) r.StartsWith("22000 6616.9"))
+    End Sub
+
     <Fact>
     Public Sub SetbackLinesKeepTheirLineTypeAfterAShortOne()
         WriteJwc("10000 10000 10000 25000", "10000 25000 28500 25000", "28500 25000 28500 23500",
