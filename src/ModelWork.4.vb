@@ -77,7 +77,7 @@ Partial Public Class ModelWork
                         WorkLine.stPoint.ptY = WorkPoint(1)
                         WorkLine.enPoint.ptX = WorkPoint(2)
                         WorkLine.enPoint.ptY = WorkPoint(3)
-                        If BsMode = 1 Then
+                        If BsMode = 0 Or BsMode = 1 Then
                             Hairetsu.stNewLine.stPoint.ptX = sx
                             Hairetsu.stNewLine.stPoint.ptY = sy
                             Hairetsu.stNewLine.enPoint.ptX = ex

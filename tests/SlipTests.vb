@@ -72,6 +72,22 @@ Public Class SlipTests
         Assert.Contains(Records(), Function(r) r.StartsWith("22000 6616.9"))
     End Sub
 
+    ''' <summary>
+    ''' Two roads, the second one's far side drawn at right angles to its boundary line: its centre
+    ''' line is its own, not the first road's drawn again.
+    ''' </summary>
+    <Fact>
+    Public Sub RoadCentreOfASquareFarSideIsNotTheRoadBefore()
+        Press({"10000 10000 10000 25000", "10000 25000 30000 25000", "30000 25000 30000 10000", "30000 10000 10000 10000",
+               "0 31000 40000 31000", "20000 4000 20000 -2000"},
+              Sub(f)
+                  MarkRoad(f, 2, 0, 31000, 40000, 31000)
+                  MarkRoad(f, 4, 20000, 4000, 20000, -2000)
+                  f.CheckBoxRoadCntr.Checked = True
+              End Sub, Function(f) f.ButtonSokutei)
+        Assert.Single(Records(), "10000 28000 30000 28000")
+    End Sub
+
     <Fact>
     Public Sub SetbackLinesKeepTheirLineTypeAfterAShortOne()
         WriteJwc("10000 10000 10000 25000", "10000 25000 28500 25000", "28500 25000 28500 23500",
