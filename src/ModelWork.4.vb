@@ -28,7 +28,7 @@ Partial Public Class ModelWork
         Dim KousaArea(NomalNum) As Integer
 
         ReDim Hairetsu.stNewCLine(NomalNum)
-        ReDim Hairetsu.stRoadCntr(NomalNum)
+        ReDim Hairetsu.stRoadCntr(UBound(Hairetsu.stRoadType))
 
         AreaNum = 0
         WorkNum = 0
@@ -136,7 +136,7 @@ Subpass:
                             Hairetsu.stNewCLine(i).stPoint.ptY = Hairetsu.stNewLine.stPoint.ptY
                             Hairetsu.stNewCLine(i).enPoint.ptX = WorkLine.enPoint.ptX
                             Hairetsu.stNewCLine(i).enPoint.ptY = WorkLine.enPoint.ptY
-                            WorkNum += 1
+                            WorkNum += 1 - KousaArea(i)
 
                             KousaArea(i) = 1
 
@@ -165,7 +165,7 @@ Subpass:
                             Hairetsu.stNewCLine(i).stPoint.ptY = WorkLine.stPoint.ptY
                             Hairetsu.stNewCLine(i).enPoint.ptX = Hairetsu.stNewLine.enPoint.ptX
                             Hairetsu.stNewCLine(i).enPoint.ptY = Hairetsu.stNewLine.enPoint.ptY
-                            WorkNum += 1
+                            WorkNum += 1 - KousaArea(i)
 
                             KousaArea(i) = 1
 
