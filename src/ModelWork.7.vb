@@ -140,6 +140,11 @@ Partial Public Class ModelWork
                     stLineC2(i + 1).stPoint.ptX = x2
                     stLineC2(i).enPoint.ptY = a1 * x2 + b1
                     stLineC2(i + 1).stPoint.ptY = a1 * x2 + b1
+                Else
+                    stLineC2(i).enPoint.ptX = x1
+                    stLineC2(i + 1).stPoint.ptX = x1
+                    stLineC2(i).enPoint.ptY = y1
+                    stLineC2(i + 1).stPoint.ptY = y1
                 End If
             Else
 
@@ -260,6 +265,11 @@ Partial Public Class ModelWork
                 stLineC2(0).stPoint.ptX = x2
                 stLineC2(i).enPoint.ptY = a1 * x2 + b1
                 stLineC2(0).stPoint.ptY = a1 * x2 + b1
+            Else
+                stLineC2(i).enPoint.ptX = x1
+                stLineC2(0).stPoint.ptX = x1
+                stLineC2(i).enPoint.ptY = y1
+                stLineC2(0).stPoint.ptY = y1
             End If
         Else
 

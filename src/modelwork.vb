@@ -470,6 +470,11 @@ Partial Public Class ModelWork
                         stLineC2(i2).enPoint.ptY = m1 * ptX3 + a1
                         stLineC2(i2 + 1).stPoint.ptY = m1 * ptX3 + a1
 
+                    Else
+                        stLineC2(i2).enPoint.ptX = ptX2
+                        stLineC2(i2 + 1).stPoint.ptX = ptX2
+                        stLineC2(i2).enPoint.ptY = ptY2
+                        stLineC2(i2 + 1).stPoint.ptY = ptY2
                     End If
                 Else
                     ' Only a width change across code 1 (one side above 1, the other 1 or less)
@@ -599,6 +604,11 @@ Partial Public Class ModelWork
                     stLineC2(kTotal).enPoint.ptY = m1 * ptX3 + a1
                     stLineC2(0).stPoint.ptY = m1 * ptX3 + a1
 
+                Else
+                    stLineC2(kTotal).enPoint.ptX = ptX2
+                    stLineC2(0).stPoint.ptX = ptX2
+                    stLineC2(kTotal).enPoint.ptY = ptY2
+                    stLineC2(0).stPoint.ptY = ptY2
                 End If
             Else
                 If ((dLoadWide(kTotal) > 1) And (dLoadWide(0) <= 1)) Or ((dLoadWide(kTotal) <= 1) And (dLoadWide(0) > 1)) Then
