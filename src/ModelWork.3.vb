@@ -54,7 +54,8 @@ Partial Public Class ModelWork
             ey = iLine2(gyou - 1).stPoint.ptY
             ' A line counts as a repeat only when its start and end match the line directly before
             ' it in iLine2, in the same direction, within 0.001. A reversed copy, or a repeat with
-            ' another line between, is kept.
+            ' another line between, is kept, and so is the last line when no line was kept before
+            ' it (line 0 was then dropped as its repeat).
             If Abs(sx - ex) < 0.001 And Abs(sy - ey) < 0.001 Then
                 isx = iLine2(gyou).enPoint.ptX
                 isy = iLine2(gyou).enPoint.ptY
@@ -64,7 +65,7 @@ Partial Public Class ModelWork
                     result = 1
                 End If
             End If
-            If result = 0 Then
+            If result = 0 Or (gyou = IX And kosuu = 0) Then
                 iLineMod(kosuu) = iLine2(gyou)
                 kosuu += 1
             End If
