@@ -519,7 +519,7 @@ Partial Public Class TextWork
             End If
 
             i = UBound(sArrayJ)
-            sArrayJ(i) = "lc1" & iCngLnType
+            sArrayJ(i) = "lc" & iCngLnType
             ReDim Preserve sArrayJ(i + 1)
 
             For j = 0 To UBound(Kinrin)

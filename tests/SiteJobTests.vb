@@ -62,6 +62,8 @@ Public Class SiteJobTests
                        "lc10 #80c0ff", "sc 30000 10000 5000 1 0 -1.5707963267949 1.5707963267949 5"}
             Assert.Contains(l, r)
         Next
+        ' The range lines take the line colour read from jwc_temp.txt again.
+        Assert.Equal("lc1", r(Array.IndexOf(r, "5000 10000 5000 25000") - 1))
         ' The fill's triangles lie in the band between the site and the range.
         Dim Tri = r.Where(Function(s) s.StartsWith("sl ")).Select(Function(s) s.Split(" "c).Skip(1).Select(AddressOf Val).ToArray()).ToArray()
         Assert.True(Tri.Length >= 10)
