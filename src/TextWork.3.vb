@@ -626,7 +626,7 @@ Partial Public Class TextWork
                     ReDim Preserve sArrayJ(s + 1)
                 End If
             Next i
-            For i = 0 To UBound(stNewHassanM5)
+            For i = 0 To UBound(stNewHassanM10)
                 px1 = stNewHassanM10(i).stLine(1).enPoint.ptX
                 py1 = stNewHassanM10(i).stLine(1).enPoint.ptY
                 px2 = stNewHassanR10(i).stCarv(0).stPoint.ptX
