@@ -2443,12 +2443,12 @@ Partial Public Class TextWork
                         End If
 
                         ' Draws a dimension only where the stLineER3 pass recorded no midpoint
-                        ' at this index (both values 0). kx0/ky0 are read with the stLineER5
-                        ' index, so stLineER3 must have had two or more entries and at least
-                        ' as many as stLineER5. This check sits outside the label condition
-                        ' above, so a segment between 2000 and 4000 long can get a dimension
-                        ' without a label.
-                        If bRikauDstncWrite = True And kx0(i) = 0 And ky0(i) = 0 Then
+                        ' at this index (both values 0, or no slot at all when that pass did
+                        ' not run or stLineER3 is shorter). kx0/ky0 are read with the stLineER5
+                        ' index. This check sits outside the label condition above, so a
+                        ' segment between 2000 and 4000 long can get a dimension without a
+                        ' label.
+                        If bRikauDstncWrite = True AndAlso (kx0 Is Nothing OrElse i > UBound(kx0) OrElse (kx0(i) = 0 And ky0(i) = 0)) Then
 
                             If Math.Sqrt((px2 - px1) ^ 2 + (py2 - py1) ^ 2) > 2000 Then
 

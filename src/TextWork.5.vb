@@ -3204,11 +3204,11 @@ Partial Public Class TextWork
                     acad.ActiveDocument.ModelSpace.AddText(res, AcadArray, sTextH).Rotate(AcadArray, Ang1)
                 End If
 
-                ' er3MidX(i) and er3MidY(i) both 0 means side i got no 3000 mark in the ER3 pass,
-                ' so the 5000 mark goes only on sides without one. This pairs stLineER5(i) with
-                ' stLineER3(i) by index. Both arrays must list sides in the same order, and
-                ' er3MidX must already cover every index of stLineER5.
-                If bRikauDstncWrite And er3MidX(i) = 0 And er3MidY(i) = 0 Then
+                ' er3MidX(i) and er3MidY(i) both 0, or no such slot (the ER3 pass did not run or
+                ' stLineER3 is shorter), means side i got no 3000 mark in the ER3 pass, so the 5000
+                ' mark goes only on sides without one. This pairs stLineER5(i) with stLineER3(i) by
+                ' index, so both arrays must list sides in the same order.
+                If bRikauDstncWrite AndAlso (er3MidX Is Nothing OrElse i > UBound(er3MidX) OrElse (er3MidX(i) = 0 And er3MidY(i) = 0)) Then
                     ' Only sides longer than 2000 get the 5000 mark; the 4000 label limit above
                     ' does not apply here.
                     If Math.Sqrt((tx - rx) ^ 2 + (ty - ry) ^ 2) > 2000 Then
