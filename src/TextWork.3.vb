@@ -2172,15 +2172,17 @@ Partial Public Class TextWork
                                     End If
                                 Next
 
-                                For j = 0 To UBound(stRoadCntr)
-                                    bx1 = stRoadCntr(j).stPoint.ptX
-                                    by1 = stRoadCntr(j).stPoint.ptY
-                                    bx2 = stRoadCntr(j).enPoint.ptX
-                                    by2 = stRoadCntr(j).enPoint.ptY
-                                    If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
-                                        JudgeHit = 1
-                                    End If
-                                Next
+                                If stRoadCntr Is Nothing = False Then
+                                    For j = 0 To UBound(stRoadCntr)
+                                        bx1 = stRoadCntr(j).stPoint.ptX
+                                        by1 = stRoadCntr(j).stPoint.ptY
+                                        bx2 = stRoadCntr(j).enPoint.ptX
+                                        by2 = stRoadCntr(j).enPoint.ptY
+                                        If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
+                                            JudgeHit = 1
+                                        End If
+                                    Next
+                                End If
 
                                 ' If nothing is hit on that side, the same test runs on the
                                 ' NormalVectorRC side, and a hit there sets JudgeHit to 2.
@@ -2205,15 +2207,17 @@ Partial Public Class TextWork
                                         End If
                                     Next
 
-                                    For j = 0 To UBound(stRoadCntr)
-                                        bx1 = stRoadCntr(j).stPoint.ptX
-                                        by1 = stRoadCntr(j).stPoint.ptY
-                                        bx2 = stRoadCntr(j).enPoint.ptX
-                                        by2 = stRoadCntr(j).enPoint.ptY
-                                        If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
-                                            JudgeHit = 2
-                                        End If
-                                    Next
+                                    If stRoadCntr Is Nothing = False Then
+                                        For j = 0 To UBound(stRoadCntr)
+                                            bx1 = stRoadCntr(j).stPoint.ptX
+                                            by1 = stRoadCntr(j).stPoint.ptY
+                                            bx2 = stRoadCntr(j).enPoint.ptX
+                                            by2 = stRoadCntr(j).enPoint.ptY
+                                            If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
+                                                JudgeHit = 2
+                                            End If
+                                        Next
+                                    End If
                                 End If
 
                                 ' The 3000 dimension runs from the midpoint out to dx3.

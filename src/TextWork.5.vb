@@ -2802,15 +2802,17 @@ Partial Public Class TextWork
                             Next
                             ' Crossing a road centre line counts the same as crossing an OrgnLine
                             ' when choosing the side.
-                            For ii As Integer = 0 To UBound(stRoadCntr)
-                                rx1 = stRoadCntr(ii).stPoint.ptX
-                                ry1 = stRoadCntr(ii).stPoint.ptY
-                                tx1 = stRoadCntr(ii).enPoint.ptX
-                                ty1 = stRoadCntr(ii).enPoint.ptY
-                                If MyCal.JdgLineIntSec(dx, dy, tx2, ty2, rx1, ry1, tx1, ty1) = True Then
-                                    j = 1
-                                End If
-                            Next
+                            If stRoadCntr IsNot Nothing Then
+                                For ii As Integer = 0 To UBound(stRoadCntr)
+                                    rx1 = stRoadCntr(ii).stPoint.ptX
+                                    ry1 = stRoadCntr(ii).stPoint.ptY
+                                    tx1 = stRoadCntr(ii).enPoint.ptX
+                                    ty1 = stRoadCntr(ii).enPoint.ptY
+                                    If MyCal.JdgLineIntSec(dx, dy, tx2, ty2, rx1, ry1, tx1, ty1) = True Then
+                                        j = 1
+                                    End If
+                                Next
+                            End If
                             ' Falling back to the NormalVectorRC side only when the LC probe found
                             ' nothing.
                             If j = 0 Then
@@ -2830,15 +2832,17 @@ Partial Public Class TextWork
                                         j = 2
                                     End If
                                 Next
-                                For ii As Integer = 0 To UBound(stRoadCntr)
-                                    rx1 = stRoadCntr(ii).stPoint.ptX
-                                    ry1 = stRoadCntr(ii).stPoint.ptY
-                                    tx1 = stRoadCntr(ii).enPoint.ptX
-                                    ty1 = stRoadCntr(ii).enPoint.ptY
-                                    If MyCal.JdgLineIntSec(dx, dy, tx2, ty2, rx1, ry1, tx1, ty1) = True Then
-                                        j = 2
-                                    End If
-                                Next
+                                If stRoadCntr IsNot Nothing Then
+                                    For ii As Integer = 0 To UBound(stRoadCntr)
+                                        rx1 = stRoadCntr(ii).stPoint.ptX
+                                        ry1 = stRoadCntr(ii).stPoint.ptY
+                                        tx1 = stRoadCntr(ii).enPoint.ptX
+                                        ty1 = stRoadCntr(ii).enPoint.ptY
+                                        If MyCal.JdgLineIntSec(dx, dy, tx2, ty2, rx1, ry1, tx1, ty1) = True Then
+                                            j = 2
+                                        End If
+                                    Next
+                                End If
                             End If
 
                             ' j of 1 or 2 means a side was found; j of 0 leaves this side with
