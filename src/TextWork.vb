@@ -64,9 +64,9 @@ Partial Public Class TextWork
             sLayerScaleN(nLp) = sLayerScale.Substring((nIndex(nLp) + 1), (nIndex(nLp + 1) - nIndex(nLp) - 1))  '各寸法線の寸法値部分を抽出
         Next nLp
         nLp = 15
-        ' Unlike parts 0 to 14, the last part starts at the space itself, so it keeps the leading
-        ' space and runs to the end of the string.
-        sLayerScaleN(nLp) = sLayerScale.Substring(nIndex(nLp))
+        ' Like parts 0 to 14, the last part starts after its space; it runs to the end of the
+        ' string.
+        sLayerScaleN(nLp) = sLayerScale.Substring(nIndex(nLp) + 1)
         LayerSep = sLayerScaleN
 
     End Function
