@@ -26,38 +26,156 @@ Public Class ExcelWork
         Dim nRow As Integer
         Dim iBottomSrow As Integer
         Dim KeyRead As Integer
-        oApp = New Global.Microsoft.Office.Interop.Excel.Application
-        oApp.DisplayAlerts = True
-        oBooks = oApp.Workbooks
-        oBook = oBooks.Open(sPath)
-        oSheets = oBook.Sheets
+        Try
+            oApp = New Global.Microsoft.Office.Interop.Excel.Application
+            oApp.DisplayAlerts = True
+            oBooks = oApp.Workbooks
+            oBook = oBooks.Open(sPath)
+            oSheets = oBook.Sheets
 
-        ' One table row per boundary line. With UBound(iLine) = 4 there are 5 lines, so data fills
-        ' rows 4 to 8 and the formatted block spans rows 1 to 3 + 5.
-        iBottomSrow = UBound(iLine) + 1
+            ' One table row per boundary line. With UBound(iLine) = 4 there are 5 lines, so data fills
+            ' rows 4 to 8 and the formatted block spans rows 1 to 3 + 5.
+            iBottomSrow = UBound(iLine) + 1
 
-        'パスは参照設定で「コンポーネント」タブ内の「※Microsoft Excel * Object Library」　*部分：バージョン例（15.0など） 
-        'にチェックを入れてください。
+            'パスは参照設定で「コンポーネント」タブ内の「※Microsoft Excel * Object Library」　*部分：バージョン例（15.0など） 
+            'にチェックを入れてください。
 
-        '　Sheets.Cells(行,列)
+            '　Sheets.Cells(行,列)
 
-        KeyRead = 0
-        For Each sheet As Global.Microsoft.Office.Interop.Excel.Worksheet In oSheets
-            If sheet.Name = "敷地境界（詳細）" Then
-                oSheet = oSheets.Item("敷地境界（詳細）")
+            KeyRead = 0
+            For Each sheet As Global.Microsoft.Office.Interop.Excel.Worksheet In oSheets
+                If sheet.Name = "敷地境界（詳細）" Then
+                    oSheet = oSheets.Item("敷地境界（詳細）")
+                    oRng = oSheet.Cells
+                    'Cellsコレクション
+                    With oRng
+                        'nRowに最終行の値が入る
+                        nRow = .Cells(.Cells.Rows.Count, 1).End(Excel.XlDirection.xlUp).Row
+                        ' Each pass removes rows 1 to 3, so nRow + 1 passes delete up to 3 × (nRow +
+                        ' 1) rows from the top. With nRow = 10 that is 33 rows, which clears the old
+                        ' table before it is redrawn.
+                        For k As Integer = 0 To nRow
+                            .Range(.Cells.Rows(1), .Cells(1).Rows(3)).EntireRow.Delete()
+                        Next
+                        ' Then clears values in columns 1 to 20 of the first nRow rows of what
+                        ' remains.
+                        .Range(.Cells(1, 1), .Cells(nRow, 20)).Value = ""
+
+                        'Cellsコレクションを指定し列を取得
+                        .Range(.Cells.Columns(1), .Cells(1).Columns(1)).EntireColumn.ColumnWidth = 3.88
+                        .Range(.Cells.Columns(2), .Cells(5).Columns(1)).EntireColumn.ColumnWidth = 13
+                        .Range(.Cells.Columns(6), .Cells(6).Columns(1)).EntireColumn.ColumnWidth = 3.88
+                        .Range(.Cells.Columns(7), .Cells(10).Columns(1)).EntireColumn.ColumnWidth = 13
+                        .Range(.Cells.Columns(11), .Cells(11).Columns(1)).EntireColumn.ColumnWidth = 3.88
+
+                        .Range(.Cells.Rows(1), .Cells.Rows(3 + iBottomSrow)).EntireRow.RowHeight = 18.75
+
+
+                        .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).Borders.LineStyle = Excel.XlLineStyle.xlContinuous '全ての罫線 
+
+                        .Range(.Cells(1, 1), .Cells(3, 11)).HorizontalAlignment = Excel.Constants.xlCenter '横位置：中央揃え
+                        .Range(.Cells(4, 1), .Cells(3 + iBottomSrow, 11)).HorizontalAlignment = Excel.Constants.xlRight '横位置：右揃え
+                        .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).VerticalAlignment = Excel.Constants.xlCenter '縦位置：中央揃え
+                        .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).ShrinkToFit = True
+
+                        ' Column 12 carries iBrdLapNum outside the bordered table. Its text is light
+                        ' grey for rows 1 to 103, which covers 100 data rows below the 3 header rows.
+                        .Range(.Cells(1, 12), .Cells(103, 12)).Font.Color = RGB(225, 225, 225)
+
+                        '結合
+                        '1～3行
+                        .Range(.Cells(1, 1), .Cells(3, 1)).Merge()
+                        .Range(.Cells(1, 2), .Cells(1, 5)).Merge()
+                        .Range(.Cells(1, 7), .Cells(1, 10)).Merge()
+
+                        .Range(.Cells(2, 2), .Cells(2, 3)).Merge()
+                        .Range(.Cells(2, 4), .Cells(2, 5)).Merge()
+                        .Range(.Cells(2, 7), .Cells(2, 8)).Merge()
+                        .Range(.Cells(2, 9), .Cells(2, 10)).Merge()
+
+                        .Range(.Cells(1, 6), .Cells(3, 6)).Merge()
+                        .Range(.Cells(1, 11), .Cells(3, 11)).Merge()
+
+                        '文字
+
+                        .Range(.Cells(1, 1), .Cells(3, 1)).Value = "No."
+                        .Range(.Cells(1, 2), .Cells(1, 5)).Value = "敷地境界線"
+                        ' This fills G1:J3 with the title, so the lines after it must stay after it:
+                        ' they overwrite rows 2 and 3 with the start, end and coordinate labels.
+                        .Range(.Cells(1, 7), .Cells(3, 10)).Value = "反対側道路"
+                        .Range(.Cells(2, 2), .Cells(2, 3)).Value = "始点"
+                        .Range(.Cells(2, 4), .Cells(2, 5)).Value = "終点"
+                        .Range(.Cells(2, 7), .Cells(2, 8)).Value = "始点"
+                        .Range(.Cells(2, 9), .Cells(2, 10)).Value = "終点"
+                        .Range(.Cells(3, 2), .Cells(3, 2)).Value = "X座標"
+                        .Range(.Cells(3, 3), .Cells(3, 3)).Value = "Y座標"
+                        .Range(.Cells(3, 4), .Cells(3, 4)).Value = "X座標"
+                        .Range(.Cells(3, 5), .Cells(3, 5)).Value = "Y座標"
+                        .Range(.Cells(3, 7), .Cells(3, 7)).Value = "X座標"
+                        .Range(.Cells(3, 8), .Cells(3, 8)).Value = "Y座標"
+                        .Range(.Cells(3, 9), .Cells(3, 9)).Value = "X座標"
+                        .Range(.Cells(3, 10), .Cells(3, 10)).Value = "Y座標"
+                        .Range(.Cells(1, 6), .Cells(3, 6)).Value = "隅切"
+                        .Range(.Cells(1, 11), .Cells(3, 11)).Value = "No."
+
+                        '数値
+
+                        For iCntZ As Integer = 0 To iBottomSrow - 1
+
+                            ' Numbering starts at 1 because the reader treats a 0 or empty column 1 as
+                            ' no data.
+                            .Cells(4 + iCntZ, 1) = iCntZ + 1
+                            .Cells(4 + iCntZ, 2) = iLine(iCntZ).stPoint.ptX
+                            .Cells(4 + iCntZ, 3) = iLine(iCntZ).stPoint.ptY
+                            .Cells(4 + iCntZ, 4) = iLine(iCntZ).enPoint.ptX
+                            .Cells(4 + iCntZ, 5) = iLine(iCntZ).enPoint.ptY
+                            If iBorder(iCntZ) = 3 Then
+                                .Cells(4 + iCntZ, 6) = "〇"
+                            End If
+                        Next
+                        ' Road rows are written independently of the boundary rows and also start on
+                        ' row 4, so the two lists may have different lengths on the same sheet.
+                        For iCntZ As Integer = 0 To UBound(stRoadType)
+
+                            .Cells(4 + iCntZ, 7) = stRoadType(iCntZ).StPoint.ptX
+                            .Cells(4 + iCntZ, 8) = stRoadType(iCntZ).StPoint.ptY
+                            .Cells(4 + iCntZ, 9) = stRoadType(iCntZ).EnPoint.ptX
+                            .Cells(4 + iCntZ, 10) = stRoadType(iCntZ).EnPoint.ptY
+                            .Cells(4 + iCntZ, 11) = stRoadType(iCntZ).iBrdNum
+                            .Cells(4 + iCntZ, 12) = stRoadType(iCntZ).iBrdLapNum
+                        Next
+                    End With
+
+                    ' Marks that the existing sheet was rewritten, so no new sheet is added below and
+                    ' cleanup takes the matching branch.
+                    KeyRead = 3
+
+                    MessageBox.Show("書き出しが完了しました。", "確認")
+
+                End If
+            Next
+
+
+            ' The workbook has no detail sheet yet, so one is added and given the same table.
+            If KeyRead <> 3 Then
+
+                oSheet = oSheets.Add()
+                oSheet.Name = "敷地境界（詳細）" 'シート名変更
+
+                iBottomSrow = UBound(iLine) + 1
+
+                'Cells(行,列)で指定する場合
                 oRng = oSheet.Cells
                 'Cellsコレクション
                 With oRng
                     'nRowに最終行の値が入る
                     nRow = .Cells(.Cells.Rows.Count, 1).End(Excel.XlDirection.xlUp).Row
-                    ' Each pass removes rows 1 to 3, so nRow + 1 passes delete up to 3 × (nRow +
-                    ' 1) rows from the top. With nRow = 10 that is 33 rows, which clears the old
-                    ' table before it is redrawn.
+                    ' On a freshly added sheet column 1 is empty, so End(xlUp) stops at row 1 and this
+                    ' loop runs twice over blank rows.
                     For k As Integer = 0 To nRow
                         .Range(.Cells.Rows(1), .Cells(1).Rows(3)).EntireRow.Delete()
                     Next
-                    ' Then clears values in columns 1 to 20 of the first nRow rows of what
-                    ' remains.
+                    'Cellsコレクション1～nRowの削除
                     .Range(.Cells(1, 1), .Cells(nRow, 20)).Value = ""
 
                     'Cellsコレクションを指定し列を取得
@@ -70,15 +188,13 @@ Public Class ExcelWork
                     .Range(.Cells.Rows(1), .Cells.Rows(3 + iBottomSrow)).EntireRow.RowHeight = 18.75
 
 
-                    .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).Borders.LineStyle = Excel.XlLineStyle.xlContinuous '全ての罫線 
+                    .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).Borders.LineStyle = Excel.XlLineStyle.xlContinuous '全ての罫線
 
                     .Range(.Cells(1, 1), .Cells(3, 11)).HorizontalAlignment = Excel.Constants.xlCenter '横位置：中央揃え
                     .Range(.Cells(4, 1), .Cells(3 + iBottomSrow, 11)).HorizontalAlignment = Excel.Constants.xlRight '横位置：右揃え
                     .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).VerticalAlignment = Excel.Constants.xlCenter '縦位置：中央揃え
                     .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).ShrinkToFit = True
 
-                    ' Column 12 carries iBrdLapNum outside the bordered table. Its text is light
-                    ' grey for rows 1 to 103, which covers 100 data rows below the 3 header rows.
                     .Range(.Cells(1, 12), .Cells(103, 12)).Font.Color = RGB(225, 225, 225)
 
                     '結合
@@ -99,8 +215,6 @@ Public Class ExcelWork
 
                     .Range(.Cells(1, 1), .Cells(3, 1)).Value = "No."
                     .Range(.Cells(1, 2), .Cells(1, 5)).Value = "敷地境界線"
-                    ' This fills G1:J3 with the title, so the lines after it must stay after it:
-                    ' they overwrite rows 2 and 3 with the start, end and coordinate labels.
                     .Range(.Cells(1, 7), .Cells(3, 10)).Value = "反対側道路"
                     .Range(.Cells(2, 2), .Cells(2, 3)).Value = "始点"
                     .Range(.Cells(2, 4), .Cells(2, 5)).Value = "終点"
@@ -121,8 +235,6 @@ Public Class ExcelWork
 
                     For iCntZ As Integer = 0 To iBottomSrow - 1
 
-                        ' Numbering starts at 1 because the reader treats a 0 or empty column 1 as
-                        ' no data.
                         .Cells(4 + iCntZ, 1) = iCntZ + 1
                         .Cells(4 + iCntZ, 2) = iLine(iCntZ).stPoint.ptX
                         .Cells(4 + iCntZ, 3) = iLine(iCntZ).stPoint.ptY
@@ -132,8 +244,6 @@ Public Class ExcelWork
                             .Cells(4 + iCntZ, 6) = "〇"
                         End If
                     Next
-                    ' Road rows are written independently of the boundary rows and also start on
-                    ' row 4, so the two lists may have different lengths on the same sheet.
                     For iCntZ As Integer = 0 To UBound(stRoadType)
 
                         .Cells(4 + iCntZ, 7) = stRoadType(iCntZ).StPoint.ptX
@@ -145,21 +255,68 @@ Public Class ExcelWork
                     Next
                 End With
 
-                ' Marks that the existing sheet was rewritten, so no new sheet is added below and
-                ' cleanup takes the matching branch.
-                KeyRead = 3
-
                 MessageBox.Show("書き出しが完了しました。", "確認")
 
+
             End If
-        Next
 
+            ' Saves in place to sPath, so Close(False) afterwards has nothing unsaved to drop.
+            oBook.Save()
 
-        ' The workbook has no detail sheet yet, so one is added and given the same table.
-        If KeyRead <> 3 Then
+            ' Child objects are released before their parents, and Quit comes before the application
+            ' object is released.
+            If KeyRead = 3 Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
+                oBook.Close(False)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oBook)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oBooks)
+                oApp.Quit()
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+            Else
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
+                oBook.Close(False)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oBook)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oBooks)
+                oApp.Quit()
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+            End If
+        Catch ex As Exception
 
+            ' Closes the workbook and quits Excel, so that no hidden Excel is left running, and
+            ' rethrows with the original stack trace.
+            If oBook IsNot Nothing Then oBook.Close(False)
+            If oApp IsNot Nothing Then oApp.Quit()
+            Throw
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Builds the same table in a new workbook and asks for a file name. If the save dialog is
+    ''' cancelled, the workbook is closed without saving and the table is discarded.
+    ''' </summary>
+    Sub NewExcelNew()
+        Dim oApp As Global.Microsoft.Office.Interop.Excel.Application = Nothing
+        Dim oBooks As Global.Microsoft.Office.Interop.Excel.Workbooks = Nothing
+        Dim oBook As Global.Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oSheets As Global.Microsoft.Office.Interop.Excel.Sheets = Nothing
+        Dim oSheet As Global.Microsoft.Office.Interop.Excel.Worksheet
+        Dim oRng As Global.Microsoft.Office.Interop.Excel.Range = Nothing
+        Dim nRow As Integer
+        Dim iBottomSrow As Integer
+        Try
+            oApp = New Global.Microsoft.Office.Interop.Excel.Application
+            oApp.DisplayAlerts = True
+            oBooks = oApp.Workbooks
+            oBook = oBooks.Add
+
+            oBook.Activate()
+
+            oSheets = oBook.Sheets
             oSheet = oSheets.Add()
             oSheet.Name = "敷地境界（詳細）" 'シート名変更
+
 
             iBottomSrow = UBound(iLine) + 1
 
@@ -169,8 +326,6 @@ Public Class ExcelWork
             With oRng
                 'nRowに最終行の値が入る
                 nRow = .Cells(.Cells.Rows.Count, 1).End(Excel.XlDirection.xlUp).Row
-                ' On a freshly added sheet column 1 is empty, so End(xlUp) stops at row 1 and this
-                ' loop runs twice over blank rows.
                 For k As Integer = 0 To nRow
                     .Range(.Cells.Rows(1), .Cells(1).Rows(3)).EntireRow.Delete()
                 Next
@@ -187,7 +342,7 @@ Public Class ExcelWork
                 .Range(.Cells.Rows(1), .Cells.Rows(3 + iBottomSrow)).EntireRow.RowHeight = 18.75
 
 
-                .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).Borders.LineStyle = Excel.XlLineStyle.xlContinuous '全ての罫線
+                .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).Borders.LineStyle = Excel.XlLineStyle.xlContinuous '全ての罫線 
 
                 .Range(.Cells(1, 1), .Cells(3, 11)).HorizontalAlignment = Excel.Constants.xlCenter '横位置：中央揃え
                 .Range(.Cells(4, 1), .Cells(3 + iBottomSrow, 11)).HorizontalAlignment = Excel.Constants.xlRight '横位置：右揃え
@@ -195,6 +350,7 @@ Public Class ExcelWork
                 .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).ShrinkToFit = True
 
                 .Range(.Cells(1, 12), .Cells(103, 12)).Font.Color = RGB(225, 225, 225)
+
 
                 '結合
                 '1～3行
@@ -254,25 +410,12 @@ Public Class ExcelWork
                 Next
             End With
 
-            MessageBox.Show("書き出しが完了しました。", "確認")
+            If Form4.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                oBook.SaveAs(Form4.SaveFileDialog1.FileName)
+            End If
 
-
-        End If
-
-        ' Saves in place to sPath, so Close(False) afterwards has nothing unsaved to drop.
-        oBook.Save()
-
-        ' Child objects are released before their parents, and Quit comes before the application
-        ' object is released.
-        If KeyRead = 3 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
-            oBook.Close(False)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oBook)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oBooks)
-            oApp.Quit()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
-        Else
+            ' The workbook is saved before the first release; the sheet and range are released before
+            ' the workbook is closed.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
@@ -281,140 +424,15 @@ Public Class ExcelWork
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oBooks)
             oApp.Quit()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
-        End If
-    End Sub
-    ''' <summary>
-    ''' Builds the same table in a new workbook and asks for a file name. If the save dialog is
-    ''' cancelled, the workbook is closed without saving and the table is discarded.
-    ''' </summary>
-    Sub NewExcelNew()
-        Dim oApp As Global.Microsoft.Office.Interop.Excel.Application = Nothing
-        Dim oBooks As Global.Microsoft.Office.Interop.Excel.Workbooks = Nothing
-        Dim oBook As Global.Microsoft.Office.Interop.Excel.Workbook = Nothing
-        Dim oSheets As Global.Microsoft.Office.Interop.Excel.Sheets = Nothing
-        Dim oSheet As Global.Microsoft.Office.Interop.Excel.Worksheet
-        Dim oRng As Global.Microsoft.Office.Interop.Excel.Range = Nothing
-        Dim nRow As Integer
-        Dim iBottomSrow As Integer
-        oApp = New Global.Microsoft.Office.Interop.Excel.Application
-        oApp.DisplayAlerts = True
-        oBooks = oApp.Workbooks
-        oBook = oBooks.Add
 
-        oBook.Activate()
+        Catch ex As Exception
 
-        oSheets = oBook.Sheets
-        oSheet = oSheets.Add()
-        oSheet.Name = "敷地境界（詳細）" 'シート名変更
-
-
-        iBottomSrow = UBound(iLine) + 1
-
-        'Cells(行,列)で指定する場合
-        oRng = oSheet.Cells
-        'Cellsコレクション
-        With oRng
-            'nRowに最終行の値が入る
-            nRow = .Cells(.Cells.Rows.Count, 1).End(Excel.XlDirection.xlUp).Row
-            For k As Integer = 0 To nRow
-                .Range(.Cells.Rows(1), .Cells(1).Rows(3)).EntireRow.Delete()
-            Next
-            'Cellsコレクション1～nRowの削除
-            .Range(.Cells(1, 1), .Cells(nRow, 20)).Value = ""
-
-            'Cellsコレクションを指定し列を取得
-            .Range(.Cells.Columns(1), .Cells(1).Columns(1)).EntireColumn.ColumnWidth = 3.88
-            .Range(.Cells.Columns(2), .Cells(5).Columns(1)).EntireColumn.ColumnWidth = 13
-            .Range(.Cells.Columns(6), .Cells(6).Columns(1)).EntireColumn.ColumnWidth = 3.88
-            .Range(.Cells.Columns(7), .Cells(10).Columns(1)).EntireColumn.ColumnWidth = 13
-            .Range(.Cells.Columns(11), .Cells(11).Columns(1)).EntireColumn.ColumnWidth = 3.88
-
-            .Range(.Cells.Rows(1), .Cells.Rows(3 + iBottomSrow)).EntireRow.RowHeight = 18.75
-
-
-            .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).Borders.LineStyle = Excel.XlLineStyle.xlContinuous '全ての罫線 
-
-            .Range(.Cells(1, 1), .Cells(3, 11)).HorizontalAlignment = Excel.Constants.xlCenter '横位置：中央揃え
-            .Range(.Cells(4, 1), .Cells(3 + iBottomSrow, 11)).HorizontalAlignment = Excel.Constants.xlRight '横位置：右揃え
-            .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).VerticalAlignment = Excel.Constants.xlCenter '縦位置：中央揃え
-            .Range(.Cells(1, 1), .Cells(3 + iBottomSrow, 11)).ShrinkToFit = True
-
-            .Range(.Cells(1, 12), .Cells(103, 12)).Font.Color = RGB(225, 225, 225)
-
-
-            '結合
-            '1～3行
-            .Range(.Cells(1, 1), .Cells(3, 1)).Merge()
-            .Range(.Cells(1, 2), .Cells(1, 5)).Merge()
-            .Range(.Cells(1, 7), .Cells(1, 10)).Merge()
-
-            .Range(.Cells(2, 2), .Cells(2, 3)).Merge()
-            .Range(.Cells(2, 4), .Cells(2, 5)).Merge()
-            .Range(.Cells(2, 7), .Cells(2, 8)).Merge()
-            .Range(.Cells(2, 9), .Cells(2, 10)).Merge()
-
-            .Range(.Cells(1, 6), .Cells(3, 6)).Merge()
-            .Range(.Cells(1, 11), .Cells(3, 11)).Merge()
-
-            '文字
-
-            .Range(.Cells(1, 1), .Cells(3, 1)).Value = "No."
-            .Range(.Cells(1, 2), .Cells(1, 5)).Value = "敷地境界線"
-            .Range(.Cells(1, 7), .Cells(3, 10)).Value = "反対側道路"
-            .Range(.Cells(2, 2), .Cells(2, 3)).Value = "始点"
-            .Range(.Cells(2, 4), .Cells(2, 5)).Value = "終点"
-            .Range(.Cells(2, 7), .Cells(2, 8)).Value = "始点"
-            .Range(.Cells(2, 9), .Cells(2, 10)).Value = "終点"
-            .Range(.Cells(3, 2), .Cells(3, 2)).Value = "X座標"
-            .Range(.Cells(3, 3), .Cells(3, 3)).Value = "Y座標"
-            .Range(.Cells(3, 4), .Cells(3, 4)).Value = "X座標"
-            .Range(.Cells(3, 5), .Cells(3, 5)).Value = "Y座標"
-            .Range(.Cells(3, 7), .Cells(3, 7)).Value = "X座標"
-            .Range(.Cells(3, 8), .Cells(3, 8)).Value = "Y座標"
-            .Range(.Cells(3, 9), .Cells(3, 9)).Value = "X座標"
-            .Range(.Cells(3, 10), .Cells(3, 10)).Value = "Y座標"
-            .Range(.Cells(1, 6), .Cells(3, 6)).Value = "隅切"
-            .Range(.Cells(1, 11), .Cells(3, 11)).Value = "No."
-
-            '数値
-
-            For iCntZ As Integer = 0 To iBottomSrow - 1
-
-                .Cells(4 + iCntZ, 1) = iCntZ + 1
-                .Cells(4 + iCntZ, 2) = iLine(iCntZ).stPoint.ptX
-                .Cells(4 + iCntZ, 3) = iLine(iCntZ).stPoint.ptY
-                .Cells(4 + iCntZ, 4) = iLine(iCntZ).enPoint.ptX
-                .Cells(4 + iCntZ, 5) = iLine(iCntZ).enPoint.ptY
-                If iBorder(iCntZ) = 3 Then
-                    .Cells(4 + iCntZ, 6) = "〇"
-                End If
-            Next
-            For iCntZ As Integer = 0 To UBound(stRoadType)
-
-                .Cells(4 + iCntZ, 7) = stRoadType(iCntZ).StPoint.ptX
-                .Cells(4 + iCntZ, 8) = stRoadType(iCntZ).StPoint.ptY
-                .Cells(4 + iCntZ, 9) = stRoadType(iCntZ).EnPoint.ptX
-                .Cells(4 + iCntZ, 10) = stRoadType(iCntZ).EnPoint.ptY
-                .Cells(4 + iCntZ, 11) = stRoadType(iCntZ).iBrdNum
-                .Cells(4 + iCntZ, 12) = stRoadType(iCntZ).iBrdLapNum
-            Next
-        End With
-
-        If Form4.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-            oBook.SaveAs(Form4.SaveFileDialog1.FileName)
-        End If
-
-        ' The workbook is saved before the first release; the sheet and range are released before
-        ' the workbook is closed.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
-        oBook.Close(False)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oBook)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oBooks)
-        oApp.Quit()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
-
+            ' Closes the workbook and quits Excel, so that no hidden Excel is left running, and
+            ' rethrows with the original stack trace.
+            If oBook IsNot Nothing Then oBook.Close(False)
+            If oApp IsNot Nothing Then oApp.Quit()
+            Throw
+        End Try
     End Sub
 
     ''' <summary>
@@ -561,7 +579,10 @@ Public Class ExcelWork
 
         Catch ex As Exception
 
-            ' Rethrows with the original stack trace.
+            ' Closes the workbook and quits Excel, so that no hidden Excel is left running, and
+            ' rethrows with the original stack trace.
+            If oBook IsNot Nothing Then oBook.Close(False)
+            If oApp IsNot Nothing Then oApp.Quit()
             Throw
         End Try
     End Sub
