@@ -267,6 +267,7 @@ Public Class ExcelWork
             ' object is released.
             If KeyRead = 3 Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oRng)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheet)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oSheets)
                 oBook.Close(False)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(oBook)
