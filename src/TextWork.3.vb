@@ -626,7 +626,7 @@ Partial Public Class TextWork
                     ReDim Preserve sArrayJ(s + 1)
                 End If
             Next i
-            For i = 0 To UBound(stNewHassanM5)
+            For i = 0 To UBound(stNewHassanM10)
                 px1 = stNewHassanM10(i).stLine(1).enPoint.ptX
                 py1 = stNewHassanM10(i).stLine(1).enPoint.ptY
                 px2 = stNewHassanR10(i).stCarv(0).stPoint.ptX
@@ -2172,15 +2172,17 @@ Partial Public Class TextWork
                                     End If
                                 Next
 
-                                For j = 0 To UBound(stRoadCntr)
-                                    bx1 = stRoadCntr(j).stPoint.ptX
-                                    by1 = stRoadCntr(j).stPoint.ptY
-                                    bx2 = stRoadCntr(j).enPoint.ptX
-                                    by2 = stRoadCntr(j).enPoint.ptY
-                                    If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
-                                        JudgeHit = 1
-                                    End If
-                                Next
+                                If stRoadCntr Is Nothing = False Then
+                                    For j = 0 To UBound(stRoadCntr)
+                                        bx1 = stRoadCntr(j).stPoint.ptX
+                                        by1 = stRoadCntr(j).stPoint.ptY
+                                        bx2 = stRoadCntr(j).enPoint.ptX
+                                        by2 = stRoadCntr(j).enPoint.ptY
+                                        If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
+                                            JudgeHit = 1
+                                        End If
+                                    Next
+                                End If
 
                                 ' If nothing is hit on that side, the same test runs on the
                                 ' NormalVectorRC side, and a hit there sets JudgeHit to 2.
@@ -2205,15 +2207,17 @@ Partial Public Class TextWork
                                         End If
                                     Next
 
-                                    For j = 0 To UBound(stRoadCntr)
-                                        bx1 = stRoadCntr(j).stPoint.ptX
-                                        by1 = stRoadCntr(j).stPoint.ptY
-                                        bx2 = stRoadCntr(j).enPoint.ptX
-                                        by2 = stRoadCntr(j).enPoint.ptY
-                                        If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
-                                            JudgeHit = 2
-                                        End If
-                                    Next
+                                    If stRoadCntr Is Nothing = False Then
+                                        For j = 0 To UBound(stRoadCntr)
+                                            bx1 = stRoadCntr(j).stPoint.ptX
+                                            by1 = stRoadCntr(j).stPoint.ptY
+                                            bx2 = stRoadCntr(j).enPoint.ptX
+                                            by2 = stRoadCntr(j).enPoint.ptY
+                                            If MyCal.JdgLineIntSec(ax4, ay4, ax3, ay3, bx1, by1, bx2, by2) = True Then
+                                                JudgeHit = 2
+                                            End If
+                                        Next
+                                    End If
                                 End If
 
                                 ' The 3000 dimension runs from the midpoint out to dx3.
@@ -2443,12 +2447,12 @@ Partial Public Class TextWork
                         End If
 
                         ' Draws a dimension only where the stLineER3 pass recorded no midpoint
-                        ' at this index (both values 0). kx0/ky0 are read with the stLineER5
-                        ' index, so stLineER3 must have had two or more entries and at least
-                        ' as many as stLineER5. This check sits outside the label condition
-                        ' above, so a segment between 2000 and 4000 long can get a dimension
-                        ' without a label.
-                        If bRikauDstncWrite = True And kx0(i) = 0 And ky0(i) = 0 Then
+                        ' at this index (both values 0, or no slot at all when that pass did
+                        ' not run or stLineER3 is shorter). kx0/ky0 are read with the stLineER5
+                        ' index. This check sits outside the label condition above, so a
+                        ' segment between 2000 and 4000 long can get a dimension without a
+                        ' label.
+                        If bRikauDstncWrite = True AndAlso (kx0 Is Nothing OrElse i > UBound(kx0) OrElse (kx0(i) = 0 And ky0(i) = 0)) Then
 
                             If Math.Sqrt((px2 - px1) ^ 2 + (py2 - py1) ^ 2) > 2000 Then
 
