@@ -150,8 +150,6 @@ Public Class ExcelWork
                     ' cleanup takes the matching branch.
                     KeyRead = 3
 
-                    MessageBox.Show("書き出しが完了しました。", "確認")
-
                 End If
             Next
 
@@ -255,13 +253,12 @@ Public Class ExcelWork
                     Next
                 End With
 
-                MessageBox.Show("書き出しが完了しました。", "確認")
-
 
             End If
 
             ' Saves in place to sPath, so Close(False) afterwards has nothing unsaved to drop.
             oBook.Save()
+            MessageBox.Show("書き出しが完了しました。", "確認")
 
             ' Child objects are released before their parents, and Quit comes before the application
             ' object is released.
