@@ -115,6 +115,8 @@ Module ChckWork
 
         Next loopCounter
 
+        ' A merge in the last pass leaves k past the shrunk array, so the last line is taken anew.
+        k = UBound(stChckLine)
         X1 = stChckLine(k).stPoint.ptX
         Y1 = stChckLine(k).stPoint.ptY
         X2 = stChckLine(k).enPoint.ptX
@@ -260,9 +262,9 @@ Module ChckWork
         idbB = 0
         k = UBound(stBackUp)
         For i = 0 To k
-            ' A slot whose start is exactly (0,0) counts as unused, and the trim keeps the leading
-            ' entries. A real vertex at the origin would be counted as well.
-            If stBackUp(i).stPoint.ptX = 0 And stBackUp(i).stPoint.ptY = 0 Then
+            ' A slot whose start and end are both exactly (0,0) counts as unused, and the trim
+            ' keeps the leading entries. A real vertex at the origin still has its other end set.
+            If stBackUp(i).stPoint.ptX = 0 And stBackUp(i).stPoint.ptY = 0 And stBackUp(i).enPoint.ptX = 0 And stBackUp(i).enPoint.ptY = 0 Then
                 idbB = idbB + 1
             End If
         Next

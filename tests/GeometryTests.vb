@@ -40,6 +40,10 @@ Public Class GeometryTests
         Assert.True(ChckWork.ChckLine(Rect.Clone()))
         SetBckDst = 5000
         Assert.False(ChckWork.ChckLine(Rect.Clone()))
+        ' A bottom side drawn in twelve pieces is still being joined in the last pass.
+        SetBckDst = 1000
+        Dim Bottom = Enumerable.Range(0, 12).SelectMany(Function(t) {22000.0 - 1000 * t, 10000})
+        Assert.True(ChckWork.ChckLine(Outline(New Double() {10000, 10000, 10000, 18000, 22000, 18000}.Concat(Bottom).ToArray())))
         Assert.True(ChckWork.JdgPntInPoly(Rect.Clone(), 15000, 12000))
         Assert.True(ChckWork.JdgPntInPoly(Rect.Clone(), 20000, 12000))
         Assert.False(ChckWork.JdgPntInPoly(Rect.Clone(), 25000, 12000))
