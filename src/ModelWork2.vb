@@ -1119,12 +1119,9 @@ Module ModelWork2
             Next
         Next
 
-        ' All four indices still 0 is read as failure. The message does not stop the routine, and
+        ' Fewer than two segments found is failure. The message does not stop the routine, and
         ' the regions below are built anyway.
-        If EnPtI = 0 And
-        EnPtO = 0 And
-        EnPtI2 = 0 And
-        EnPtO2 = 0 Then
+        If Cnt < 2 Then
 
             MessageBox.Show("ソリッドを作成できません。",
                             "エラー",
@@ -1159,7 +1156,8 @@ Module ModelWork2
                 End If
             Next
         Else
-            ' Wrapped case: the outer vertices after EnPtO to the end, then from 0 up to EnPtO2.
+            ' Wrapped case: the outer vertices after EnPtO to the end, then from 0 up to the one
+            ' before EnPtO2, which the second axis adds.
             For J = 0 To J2Max  'Outer/Inner Loop
                 If J > EnPtO Then
                     stRange1(2 + CLMN).ptX = stPolylineOt(J).ptX    '1.Outer line end to start
@@ -1168,7 +1166,7 @@ Module ModelWork2
                 End If
             Next
 
-            For J = 0 To EnPtO2  'Outer/Inner Loop
+            For J = 0 To EnPtO2 - 1  'Outer/Inner Loop
                 stRange1(2 + CLMN).ptX = stPolylineOt(J).ptX    '1.Outer line end to start
                 stRange1(2 + CLMN).ptY = stPolylineOt(J).ptY    'Outer/Inner Loop
                 CLMN = CLMN + 1
@@ -1247,7 +1245,7 @@ Module ModelWork2
                 End If
             Next
 
-            For J = 0 To EnPtO  'Outer/Inner Loop
+            For J = 0 To EnPtO - 1  'Outer/Inner Loop
                 stRange2(2 + CLMN).ptX = stPolylineOt(J).ptX    '1.Outer line end to start
                 stRange2(2 + CLMN).ptY = stPolylineOt(J).ptY    'Outer/Inner Loop
                 CLMN = CLMN + 1
@@ -1310,15 +1308,15 @@ Module ModelWork2
         Dim stKouhoLine As New List(Of Integer)
         Dim stKouhoMin As New List(Of Integer)
 
-        AreaCal2(stStrtPoly)
         iKMax = UBound(stStrtPoly)
         ' Fewer than three points cannot form a triangle.
         If iKMax < 2 Then
             MessageBox.Show("入力点が不足しています。" & vbCrLf &
                     "処理を中止します。", "エラー")
             Application.Exit()
-
+            Exit Sub
         End If
+        AreaCal2(stStrtPoly)
         Dim stStrtPoly2(), stStrtPoly3(2) As Hairetsu.Point
 
         If iKMax > 2 Then

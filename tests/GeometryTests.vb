@@ -50,6 +50,18 @@ Public Class GeometryTests
     End Sub
 
     <Fact>
+    Public Sub TriangulationOfTwoPointsStopsAtItsMessage()
+        Dim Two(1) As Point
+        Two(1).ptX = 10000
+        Using Answer As New MessageAnswer
+            ModelWork2.SansyaMain(Two)
+            ' The quit that Application.Exit posts is taken here, as the program's own loop would.
+            Application.DoEvents()
+            Assert.Contains(Answer.Texts, Function(t) t.Contains("入力点が不足しています"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NeighbourRangeLiesOutsideEachEdge()
         iLine = Rect.Clone()
         KinrinDst = 5000
