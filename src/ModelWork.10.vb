@@ -479,6 +479,7 @@ Public Class PictureBoxDraw
 
             Dim p As New Pen(Color.Black, 1)        '線分の描画
             wG.DrawLine(p, Sx, Sy, Ex, Ey)
+            p.Dispose()
 
         Next i
         Dim RdPnt As Single = 10        '点の表示用
@@ -510,6 +511,7 @@ Public Class PictureBoxDraw
 
                     Next
                 End With
+                PntPend.Dispose()
 
             End If
         End If
@@ -577,6 +579,7 @@ Public Class PictureBoxDraw
                 End If
 
             End If
+            p3.Dispose()
 
         Next j
 
@@ -608,6 +611,7 @@ Public Class PictureBoxDraw
                     wG.DrawLine(p2, Sx, Sy, Ex, Ey)
                 End If
 
+                p2.Dispose()
                 j += 1
             Loop Until j > 0
 
@@ -651,6 +655,7 @@ Public Class PictureBoxDraw
                         NumCnt = 0
                     End If
 
+                    p2.Dispose()
                 Next j
             End If
         End If
@@ -691,6 +696,7 @@ Public Class PictureBoxDraw
 
                 End If
 
+                p4.Dispose()
             Next j
 
             '道路幅員のライン描画
@@ -717,6 +723,7 @@ Public Class PictureBoxDraw
                     wG.DrawLine(p2, Sx, Sy, Ex, Ey)
                 End If
 
+                p2.Dispose()
             Next j
 
         End If
@@ -760,11 +767,16 @@ Public Class PictureBoxDraw
                         NumCnt = 0
                     End If
 
+                    p2.Dispose()
                 Next j
             End If
         End If
         wG.Dispose()
+        fnt2.Dispose()
+        ' The previous bitmap is disposed once the new one is shown.
+        Dim OldImage As Image = MyPictureBox.Image
         MyPictureBox.Image = Mcl
+        If OldImage IsNot Nothing Then OldImage.Dispose()
 
     End Sub
 
