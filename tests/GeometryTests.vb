@@ -40,9 +40,25 @@ Public Class GeometryTests
         Assert.True(ChckWork.ChckLine(Rect.Clone()))
         SetBckDst = 5000
         Assert.False(ChckWork.ChckLine(Rect.Clone()))
+        ' A bottom side drawn in twelve pieces is still being joined in the last pass.
+        SetBckDst = 1000
+        Dim Bottom = Enumerable.Range(0, 12).SelectMany(Function(t) {22000.0 - 1000 * t, 10000})
+        Assert.True(ChckWork.ChckLine(Outline(New Double() {10000, 10000, 10000, 18000, 22000, 18000}.Concat(Bottom).ToArray())))
         Assert.True(ChckWork.JdgPntInPoly(Rect.Clone(), 15000, 12000))
         Assert.True(ChckWork.JdgPntInPoly(Rect.Clone(), 20000, 12000))
         Assert.False(ChckWork.JdgPntInPoly(Rect.Clone(), 25000, 12000))
+    End Sub
+
+    <Fact>
+    Public Sub TriangulationOfTwoPointsStopsAtItsMessage()
+        Dim Two(1) As Point
+        Two(1).ptX = 10000
+        Using Answer As New MessageAnswer
+            ModelWork2.SansyaMain(Two)
+            ' The quit that Application.Exit posts is taken here, as the program's own loop would.
+            Application.DoEvents()
+            Assert.Contains(Answer.Texts, Function(t) t.Contains("入力点が不足しています"))
+        End Using
     End Sub
 
     <Fact>
