@@ -1,5 +1,5 @@
 ' Stand-in for AutoCAD, a CAD system this machine does not have. It is a plain stand-in, not a
-' rebuild. It has only the members that TextWork.5.vb (AcadOut) and TextWork.6.vb (AcadOut2) call.
+' rebuild. It has only the members that TextWork.AcadOut.vb (AcadOut) and TextWork.AcadOut2.vb (AcadOut2) call.
 ' The program reaches it through GetObject(, "AutoCAD.Application") (see GetObject.vb).
 '
 ' Nothing is drawn. Each Add... call writes one line to standard output, and so does Rotate.
@@ -21,7 +21,7 @@
 '
 ' The example line TEXT "5m" at 1000,2000 h=250 rot=0.000 lt=ByLayer is followed by
 ' ROTATE "5m" base=1000,2000 by=1.571 -> at 1000,2000 rot=1.571 when the caller rotates it.
-' Text that is never rotated (TextWork.6.vb, the site-area label) only has its TEXT line.
+' Text that is never rotated (TextWork.AcadOut2.vb, the site-area label) only has its TEXT line.
 '
 ' A new document's active linetype is "ByLayer". "ByLayer", "ByBlock" and "Continuous" are
 ' loaded. Any other name, such as "CENTER", raises an error from Linetypes.Item until
