@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports System.Math
 Imports ClassLibraryThings
-Imports ClassLibraryThings.MyCalculation
 Partial Public Class ModelWork
     Sub KinrinAreaMake()
         Dim DXF_LNG1(3) As Double
