@@ -143,7 +143,6 @@ Module ChckWork
         ' Sized at twice the edge count. Only slots 0 to k-1 get written, so 4 edges give 8 slots
         ' with indices 0 to 3 filled, and the rest are trimmed below.
         Dim stBackUp As Line() = New Line(k * 2 - 1) {}
-        Dim stBackUp2 As Line() = New Line(k * 2 - 1) {}
         Dim d(3) As Double
         Dim dd(3) As Double
 

@@ -2,7 +2,6 @@ Partial Public Class ModelWork
 
     'ロード時保存していたLine情報から幅員0のLine情報を削除する
     Public Sub LineNumAdjust()
-        Dim stArea(3) As Double
         Dim i, NumCnt, L2 As Integer
         L2 = UBound(dLoadWide)
         ReDim iLine2(L2)

@@ -10,7 +10,6 @@ Partial Public Class ModelWork
     ''' </summary>
     Public Sub MinashisenKetsugouE()
 
-        Dim ddSuitei(3) As Double
         Dim i As Integer
         Dim x0, y0, x1, y1 As Double
         Dim itemp As Integer

@@ -19,7 +19,7 @@ Partial Public Class ModelWork
         Dim gyou As Integer
         Dim sx, sy, ex, ey As Double
         Dim isx, isy, iex, iey As Double
-        Dim jsx, jsy, jex, jey As Double
+        Dim jsx, jsy As Double
         Dim cnt, result As Integer
 
         '最初の線はそのまま入れる

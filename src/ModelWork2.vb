@@ -17,7 +17,7 @@ Module ModelWork2
     ''' out of range.
     ''' </summary>
     Public Function AreaCal2(PolyLine As Hairetsu.Point()) As Double
-        Dim X, Y, YMae, YAto, Area2 As Double
+        Dim X, YMae, YAto, Area2 As Double
         Dim nP As Integer
 
         Area2 = 0
@@ -54,7 +54,6 @@ Module ModelWork2
     Public Sub OffsetMake()
         Dim I, J, JMax, J2Max As Integer
         Dim K, K2Max, L, cnt3, CntOfs, JDGTP As Integer
-        Dim stPointX, stPointY, enPointX, enPointY As Double
         Dim stInPtX, stInPtY, enInPtX, enInPtY As Double
         Dim stOutPtX, stOutPtY, enOutPtX, enOutPtY As Double
         Dim stOofstX, stOofstY, enOofstX, enOofstY As Double
@@ -959,10 +958,10 @@ Module ModelWork2
     ''' treated as closed, with the last vertex linking back to vertex 0.
     ''' </summary>
     Public Sub SolidMake()
-        Dim I, J, K, L, EnPtI, EnPtO, EnPtI2, EnPtO2, Cnt As Integer
+        Dim I, J, K, EnPtI, EnPtO, EnPtI2, EnPtO2, Cnt As Integer
         Dim InPtX, InPtY, OutPtX, OutPtY As Double
-        Dim AxisAX, AxisAY, AxisBX, AxisBY, AxisCX, AxisCY As Double
-        Dim JgsizIn1, JgsizIn2, JgsizOt1, JgsizOt2 As Integer
+        Dim AxisAX, AxisAY, AxisBX, AxisBY As Double
+        Dim JgsizIn1, JgsizIn2, JgsizOt1 As Integer
         Dim lnAxis As Hairetsu.Line, lnAxis2 As Hairetsu.Line
         Dim SltList As New List(Of Integer)
         Dim J1Max, J2Max As Integer
@@ -1133,7 +1132,7 @@ Module ModelWork2
         ' length at the end.
         ReDim stRange1(J1Max + J2Max + 100)
         ReDim stRange2(J1Max + J2Max + 100)
-        Dim CLMN, CLMN2 As Integer
+        Dim CLMN As Integer
         CLMN = 0  'Column count
 
 
@@ -1299,13 +1298,12 @@ Module ModelWork2
     ''' </summary>
     Public Sub SansyaMain(stStrtPoly As Hairetsu.Point())
 
-        Dim I, J, K, L, M, Cnt, iKMax, JKMAX, flg As Integer
+        Dim J, K, L, Cnt, iKMax, JKMAX, flg As Integer
         Dim ptX, ptY, ptXa, ptYa, ptXb, ptYb, ptXc, ptYc As Double
         Dim SQInterior, SqInterior2, SQAreaMin As Double
         Dim ptXY, SQAreaMinAngel, ptXJkg, ptYJkg As Double
         Dim MinJ As Integer
 
-        Dim stKouhoLine As New List(Of Integer)
         Dim stKouhoMin As New List(Of Integer)
 
         iKMax = UBound(stStrtPoly)
@@ -1326,7 +1324,6 @@ Module ModelWork2
             ' triangles.
             JKMAX = iKMax - 2
             ReDim stTriAngle(JKMAX)
-            Dim stInterina(JKMAX) As Hairetsu.Triangle
             For J = 0 To JKMAX
 
                 SQInterior = AreaCal2(stStrtPoly)

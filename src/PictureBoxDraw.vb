@@ -265,10 +265,8 @@ Public Class PictureBoxDraw
     '===================================================================================================
     Public Sub PositionMake()
 
-        Dim arX, arY As Single     '表示の中央位置
         Dim Sx As Double, Sy As Double, Ex As Double, Ey As Double      '線分の始点と終点
         Dim SMX, SMY, BigX, BigY As Single    '北西及び北東
-        Dim bX As Single, bY As Single '現状PictureBox有効領域幅及び有効領域高さ
         Dim MargineX As Single, MargineY As Single
 
         Dim i As Integer                '汎用カウンタ
@@ -465,7 +463,7 @@ Public Class PictureBoxDraw
             End If
         End If
 
-        Dim j As Integer, m As Integer
+        Dim j As Integer
 
         ReadLineNum = UBound(stVolPnt)
         ' stVolPnt is a polyline, and segment j joins point j to point j + 1.

@@ -16,8 +16,6 @@ Partial Public Class TextWork
     Public Sub AcadOut2()
 
         Dim objAcApp As AcadApplication = Nothing
-        Dim adoParams(0) As Object
-        Dim adoLayers(0) As Object
         Dim adDPoints(2) As Double
         Dim adDPoints2(2) As Double
         Dim adLayerPnts(2) As Double
@@ -25,11 +23,6 @@ Partial Public Class TextWork
         ' π: Atan(1) is π/4, so the product is 3.14159…. Every rotation and arc angle below is in
         ' radians built from this value.
         Dim Const_Renamed As Double = Math.Atan(1) * 4
-        Dim adRad(3) As Double
-        'レイヤー名をセット
-        Dim strLayerName(9) As String
-        Dim strLayerName2(9) As String
-        Dim adoLayerCnt(9) As Integer
 
         Dim cntR1 As Integer, cntC1 As Integer
         Dim cnt1 As Integer, cnt2 As Integer
@@ -37,36 +30,26 @@ Partial Public Class TextWork
         Dim XsTn1 As Double, YsTn1 As Double, XeTn1 As Double, YeTn1 As Double
         Dim XsTn As Double, YsTn As Double, XeTn As Double, YeTn As Double
         Dim XdTh As Double, YdTh As Double
-        Dim Xend1 As Double, Yend1 As Double, Xend2 As Double, Yend2 As Double, Xend3 As Double, Yend3 As Double, Xend4 As Double, Yend4 As Double
+        Dim Xend1 As Double, Yend1 As Double, Xend2 As Double, Yend2 As Double
         Dim dX As Double, dY As Double
-        Dim DX1 As Double, DY1 As Double, Dx2 As Double, DY2 As Double
-        Dim DX3 As Double, DY3 As Double, DX4 As Double, DY4 As Double
 
         Dim ElseX As Double, OutsideX As Double, ElbowX As Double, ElseY As Double, OutsideY As Double, ElbowY As Double
-        Dim OutsideHnntnX As Double, OutsideHnntnY As Double
 
-        Dim VectorX As Double, VectorY As Double
         Dim TextCenterX As Double, TextCenterY As Double
         Dim dAtanDk As Double
 
         Dim adoPrevLType As Object
         Dim AngleA As Double, AngleB As Double
         Dim strText As String
-        Dim dDistance As Double, dDistance2 As Double, EndX As Double, EndY As Double
-        Dim EndX2 As Double, EndY2 As Double, EndX3 As Double, EndY3 As Double, EndX4 As Double, EndY4 As Double
-        Dim ArcRd As Integer
+        Dim dDistance As Double, dDistance2 As Double
+        Dim EndX3 As Double, EndY3 As Double, EndX4 As Double, EndY4 As Double
         Dim EndX5 As Double, EndY5 As Double, EndX6 As Double, EndY6 As Double, EndX7 As Double, EndY7 As Double, EndX8 As Double, EndY8 As Double
-        Dim C As Integer, D As Integer
+        Dim C As Integer
         Dim cntlop As Integer, cntFlg As Integer
         Dim ConstVol As Double
-        Dim dTexLength As Double
         Dim dAreaSumFrag As Double
         Dim dLL As Double
-        Dim lamda As Double
-        Dim dAreaSums As Double
         Dim LoopCnt As Integer
-
-        Dim MyStyleFG As Long
 
         'CAD作成時の一度の文字サイズ補正
         iScale = 1

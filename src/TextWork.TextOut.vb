@@ -9,8 +9,6 @@ Partial Public Class TextWork
     ''' state.
     ''' </summary>
     Public Sub TextOut(ByVal InptFlg As Integer)
-        Dim Line(3) As Double
-        Dim sSntk(9) As String, sSTnk(9) As String, iMsTnk(9) As Integer
         Dim i As Integer, j As Integer, k As Integer, s As Integer
         Dim Call1 As Integer
 

@@ -13,10 +13,6 @@ Partial Public Class TextWork
     ''' </summary>
     Public Sub TextOut2()
 
-        Dim dblNum(3) As Double
-        Dim strLeftCutArray(9) As String
-        Dim strBackArray(9) As String
-        Dim lngBackCntrArray(9) As Integer
         Dim i As Integer, j As Integer, k As Integer
         Dim xyaaa As Integer
         Dim tmpDbl As Double
