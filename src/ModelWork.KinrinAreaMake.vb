@@ -88,8 +88,7 @@ Partial Public Class ModelWork
                 d = 0
                 ' DXF_LNG1 has room for four values, so each helper copied this way must return at
                 ' most four; slots it leaves unfilled keep the previous call's numbers.
-                Dim vecq As Double() = MyCal.VecParaMoveLeft(stPtX, stPtY, enPtX, enPtY, CuttingSt)
-                For Each DXF_LNG In vecq
+                For Each DXF_LNG In MyCal.VecParaMoveLeft(stPtX, stPtY, enPtX, enPtY, CuttingSt)
                     DXF_LNG1(d) = DXF_LNG
                     d = d + 1
                 Next
@@ -122,8 +121,7 @@ Partial Public Class ModelWork
                     d = 0
                     ' The first result pair becomes the end of edge a, the second pair the start
                     ' of edge a + 1.
-                    Dim vecq As Double() = MyCal.LineIntSec(stPtX, stPtY, enPtX, enPtY, SttX1, SttY1, EndtX1, EndtY1)
-                    For Each DXF_LNG In vecq
+                    For Each DXF_LNG In MyCal.LineIntSec(stPtX, stPtY, enPtX, enPtY, SttX1, SttY1, EndtX1, EndtY1)
                         DXF_LNG1(d) = DXF_LNG
                         d = d + 1
                     Next
@@ -154,8 +152,7 @@ Partial Public Class ModelWork
             If stPoly(0).inAngle >= PI Then
                 ''ドーナツでない時
                 d = 0
-                Dim vecq As Double() = MyCal.LineIntSec(stPtX, stPtY, enPtX, enPtY, SttX1, SttY1, EndtX1, EndtY1)
-                For Each DXF_LNG In vecq
+                For Each DXF_LNG In MyCal.LineIntSec(stPtX, stPtY, enPtX, enPtY, SttX1, SttY1, EndtX1, EndtY1)
                     DXF_LNG1(d) = DXF_LNG
                     d = d + 1
                 Next
@@ -220,9 +217,8 @@ Partial Public Class ModelWork
                         ' closer than 10.
                         If Sqrt(x1 ^ 2 + y1 ^ 2) < CuttingSt * 2 Then
                             d = 0
-                            Dim vecq As Double() = MyCal.ArcIntSec2(stPtX, stPtY, enPtX, enPtY, SttX1, SttY1, X3, Y3, CuttingSt, CuttingSt, x1, y1 * 1)
                             ''場合・・・ラインとラインが交わる
-                            For Each DXF_LNG In vecq
+                            For Each DXF_LNG In MyCal.ArcIntSec2(stPtX, stPtY, enPtX, enPtY, SttX1, SttY1, X3, Y3, CuttingSt, CuttingSt, x1, y1 * 1)
                                 DXF_LNG1(d) = DXF_LNG
                                 d = d + 1
                             Next
@@ -305,8 +301,7 @@ Partial Public Class ModelWork
                         ' result pair is the point on the arc, the second the point on that edge.
                         If Chk < 1 And stPoly(Lnn).inAngle < PI Then ''小さい角度の時・・・ドーナツ内にない時
                             d = 0
-                            Dim vecq As Double() = MyCal.ArcSegIntSec(stPtX, stPtY, enPtX, enPtY, x2, y2, SttX1, SttY1, CuttingSt)    ''90度にとしてのArc　と　線　の交差
-                            For Each DXF_LNG In vecq
+                            For Each DXF_LNG In MyCal.ArcSegIntSec(stPtX, stPtY, enPtX, enPtY, x2, y2, SttX1, SttY1, CuttingSt)    ''90度にとしてのArc　と　線　の交差
                                 DXF_LNG1(d) = DXF_LNG
                                 d = d + 1
                             Next
@@ -380,8 +375,7 @@ Partial Public Class ModelWork
                         If MyCal.JdgLineIntSec(enPtX, enPtY, EndtX1, EndtY1, X3, Y3, X4, Y4) And Chk < 1 Then
                             enLn1 = a
                             d = 0
-                            Dim vecq As Double() = MyCal.LineIntSec(enPtX, enPtY, EndtX1, EndtY1, X3, Y3, X4, Y4)
-                            For Each DXF_LNG In vecq
+                            For Each DXF_LNG In MyCal.LineIntSec(enPtX, enPtY, EndtX1, EndtY1, X3, Y3, X4, Y4)
                                 DXF_LNG1(d) = DXF_LNG
                                 d = d + 1
                             Next
@@ -436,8 +430,7 @@ Partial Public Class ModelWork
                             ' Tests this offset edge against the arc around corner a; here the
                             ' first pair lies on the edge and the second on the arc, the reverse
                             ' of the call above.
-                            Dim vecq As Double() = MyCal.ArcSegIntSec(SttX1, SttY1, X3, Y3, enPtX, enPtY, EndtX1, EndtY1, CuttingSt)
-                            For Each DXF_LNG In vecq
+                            For Each DXF_LNG In MyCal.ArcSegIntSec(SttX1, SttY1, X3, Y3, enPtX, enPtY, EndtX1, EndtY1, CuttingSt)
                                 DXF_LNG1(d) = DXF_LNG
                                 d = d + 1
                             Next

@@ -430,8 +430,7 @@ Public Class PictureBoxDraw
 
         Next i
         Dim RdPnt As Single = 10        '点の表示用
-        Dim FontName2 As String = "ＭＳ Ｐゴシック"
-        Dim fnt2 As New Font(FontName2, WidthChar)
+        Dim fnt2 As New Font("ＭＳ Ｐゴシック", WidthChar)
         Dim Pointn As String
         Dim X2, Y2 As Single
 

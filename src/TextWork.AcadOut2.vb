@@ -46,7 +46,6 @@ Partial Public Class TextWork
         Dim EndX5 As Double, EndY5 As Double, EndX6 As Double, EndY6 As Double, EndX7 As Double, EndY7 As Double, EndX8 As Double, EndY8 As Double
         Dim C As Integer
         Dim cntlop As Integer, cntFlg As Integer
-        Dim ConstVol As Double
         Dim dAreaSumFrag As Double
         Dim dLL As Double
         Dim LoopCnt As Integer
@@ -989,10 +988,9 @@ CopyDstncSt:            '壁面後退距離表記用
 
                 '形状表記用
 
-                ConstVol = KinrinDst
                 ' C is an Integer, so the arc radius is KinrinDst rounded to a whole unit. VB
                 ' rounds halves to the even neighbour, so 4500.5 becomes 4500.
-                C = ConstVol
+                C = KinrinDst
                 cnt1 = 0
                 ' Line i is paired with line i + 1, hence the upper bound of UBound - 1; the
                 ' last/first pair is handled after the loop. stLineM(i) must be the outline corner

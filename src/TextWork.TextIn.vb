@@ -76,13 +76,11 @@ Partial Public Class TextWork
         '
         iScale = 1 / iLyrNm(TG)
 
-        Dim LenC As Integer
         For i = 0 To UBound(sArrayJ)
             S = sArrayJ(i)
             ' The line must hold ten values after the tag. The last value is taken from its space
             ' to the end of the line.
             If Left(S, 3) = "hcw" Then ' "hcw."の後に03/02/16
-                LenC = S.Length
                 j = 0
                 ArrWord(0) = S.IndexOf(" ", 3)
                 For j = 1 To 9
@@ -100,7 +98,6 @@ Partial Public Class TextWork
 
             If Left(S, 3) = "hch" Then ' "hch."の後に03/02/16
 
-                LenC = S.Length
                 j = 0
                 ArrWord(0) = S.IndexOf(" ", 3)
                 For j = 1 To 9

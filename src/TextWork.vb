@@ -45,9 +45,7 @@ Partial Public Class TextWork
         '------------------------------------------------------------------------------------
         Dim nIndex(15) As Integer
         Dim sLayerScaleN(15) As String
-        Dim nMsgBndy As Integer
         Dim nLp As Integer
-        nMsgBndy = sLayerScale.Length()
         nLp = 0
         ' Searching from index 2 skips the first two characters, so a space there is never taken
         ' as the first separator.
