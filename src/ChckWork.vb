@@ -360,7 +360,7 @@ Module ChckWork
 
         ' Endpoints match within 0.001 on each axis. The range check along the edge is inclusive
         ' and has no tolerance.
-        Dim dist As Double
+        Dim Slope As Double
 
         JdgPntOnLine = False
 
@@ -386,10 +386,10 @@ Module ChckWork
             Else
                 ' For sloped edges the 0.001 is measured vertically, so steep edges accept far
                 ' less perpendicular offset. At slope 1000 that is about 0.000001.
-                dist = (Y4 - Y3) / (X4 - X3)
-                Dim Bunsu As Double = Y3 - (dist * X3)
+                Slope = (Y4 - Y3) / (X4 - X3)
+                Dim Intercept As Double = Y3 - (Slope * X3)
 
-                If Math.Abs(Y1 - (dist * X1 + Bunsu)) < 0.001 Then
+                If Math.Abs(Y1 - (Slope * X1 + Intercept)) < 0.001 Then
 
                     If X4 > X3 Then
                         If X1 >= X3 And X1 <= X4 Then
@@ -417,9 +417,8 @@ Module ChckWork
     Public Function AreaCal(stLine() As Line) As Double
 
         Dim i As Integer
-        Dim x1, x2, x3 As Double
-        Dim Val As Double = 0
-        Dim AreaVal As Double
+        Dim X, YMae, YAto As Double
+        Dim Sum As Double = 0
 
         i = UBound(stLine)
 
@@ -429,22 +428,21 @@ Module ChckWork
 
         For ii As Integer = 0 To i
             If ii = 0 Then
-                x1 = stLine(ii).stPoint.ptX
-                x2 = stLine(i).stPoint.ptY
-                x3 = stLine(ii + 1).stPoint.ptY
+                X = stLine(ii).stPoint.ptX
+                YMae = stLine(i).stPoint.ptY
+                YAto = stLine(ii + 1).stPoint.ptY
             ElseIf ii < i Then
-                x1 = stLine(ii).stPoint.ptX
-                x2 = stLine(ii - 1).stPoint.ptY
-                x3 = stLine(ii + 1).stPoint.ptY
+                X = stLine(ii).stPoint.ptX
+                YMae = stLine(ii - 1).stPoint.ptY
+                YAto = stLine(ii + 1).stPoint.ptY
             Else
-                x1 = stLine(i).stPoint.ptX
-                x2 = stLine(i - 1).stPoint.ptY
-                x3 = stLine(0).stPoint.ptY
+                X = stLine(i).stPoint.ptX
+                YMae = stLine(i - 1).stPoint.ptY
+                YAto = stLine(0).stPoint.ptY
             End If
-            Val = Val + (x1 * (x3 - x2))
+            Sum = Sum + (X * (YAto - YMae))
         Next ii
-        AreaVal = Val / 2
-        Return AreaVal
+        Return Sum / 2
 
     End Function
 
