@@ -24,7 +24,7 @@ Module ChckWork
 
         Dim MrgFlg As Integer
 
-        Dim SetBrckDis As Single
+        Dim SetBckDis As Single
         Dim dblPX1 As Double
         Dim dblPY1 As Double
         Dim dblPX2 As Double
@@ -156,12 +156,12 @@ Module ChckWork
             X2 = stChckLine(i - 1).enPoint.ptX
             Y2 = stChckLine(i - 1).enPoint.ptY
 
-            SetBrckDis = SetBckDst
+            SetBckDis = SetBckDst
             j = 0
 
             ' Returns start X, start Y, end X, end Y of the shifted edge. Which side is inward
             ' depends on vertex order, which is why the area test at the end decides the result.
-            For Each dblP1 In MyCal.VecParaMoveRight(X1, Y1, X2, Y2, SetBrckDis)
+            For Each dblP1 In MyCal.VecParaMoveRight(X1, Y1, X2, Y2, SetBckDis)
                 d(j) = dblP1
                 j = j + 1
             Next
@@ -179,7 +179,7 @@ Module ChckWork
                 j = 0
 
                 d = New Double(3) {}
-                For Each dblP1 In MyCal.VecParaMoveRight(dblBX1, dblBY1, dblBX2, dblBY2, SetBrckDis)
+                For Each dblP1 In MyCal.VecParaMoveRight(dblBX1, dblBY1, dblBX2, dblBY2, SetBckDis)
                     d(j) = dblP1
                     j = j + 1
                 Next
@@ -222,7 +222,7 @@ Module ChckWork
                 j = 0
 
                 d = New Double(3) {}
-                For Each dblP1 In MyCal.VecParaMoveRight(dblBX1, dblBY1, dblBX2, dblBY2, SetBrckDis)
+                For Each dblP1 In MyCal.VecParaMoveRight(dblBX1, dblBY1, dblBX2, dblBY2, SetBckDis)
                     d(j) = dblP1
                     j = j + 1
                 Next

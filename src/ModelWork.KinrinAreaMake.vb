@@ -13,12 +13,12 @@ Partial Public Class ModelWork
         ''始点の位置検討
         Dim x1 As Double, y1 As Double, x2 As Double, y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double
         Dim InAng, StAng, CnAng, EnAng As Double, StV As Double, CnV As Double, EnV As Double, ArcV As Double
-        ' Ang holds the largest area found so far; starting it at 1 means an outline of area 1 or
+        ' MaxArea holds the largest area found so far; starting it at 1 means an outline of area 1 or
         ' less is never kept, and if no pass beats it stLineM and Kinrin end up Nothing.
-        Dim Ang, AreaC As Double :Ang = 1
+        Dim MaxArea, AreaC As Double :MaxArea = 1
         Dim Ending As Integer, Max As Integer
         Dim stLn1 As Integer, enLn1 As Integer, stLn2 As Integer, enLn2 As Integer, Chk As Integer
-        Dim stLine() As Line, streine2() As Line, KinrinMax() As Line
+        Dim stLine() As Line, stLineMMax() As Line, KinrinMax() As Line
 
         ReDim stLineM(UBound(iLine))
         If UBound(iLine) > 2 Then
@@ -182,7 +182,7 @@ Partial Public Class ModelWork
             Next
 
             ''全ての線に対しての距離を比べる(Kinrinの線に対してstline)
-            Const SegmentAng As Double = 0.001
+            Const SegmentLngth As Double = 0.001
             ' f = -1 lets the first Lnn through; afterwards f is the last edge that absorbed a
             ' cut, and any Lnn below it is skipped because its edges were already collapsed.
             f = -1
@@ -316,17 +316,17 @@ Partial Public Class ModelWork
                                 ' The ratio places the second result along stLine(a - 1) from its
                                 ' start, and 0 to 1 means between its ends; for example start x 0,
                                 ' end x 10 and point x 4 gives 0.4. When one coordinate difference
-                                ' falls below SegmentAng only the other ratio is used, so no
+                                ' falls below SegmentLngth only the other ratio is used, so no
                                 ' division by a zero difference happens.
                                 If SttX1 - x2 <> 0 And SttY1 - y2 <> 0 Then ''xとyの長さがの時
                                     If ((StV >= EnAng And StV <= StAng) Or (StV + PI * 2 >= EnAng And StV + PI * 2 <= StAng)) And (DXF_LNG1(2) - x2) / (SttX1 - x2) >= 0 And (DXF_LNG1(2) - x2) / (SttX1 - x2) <= 1 And (DXF_LNG1(3) - y2) / (SttY1 - y2) >= 0 And (DXF_LNG1(3) - y2) / (SttY1 - y2) <= 1 Then
                                         stLn1 = a - 1
                                     End If
-                                ElseIf SttX1 - x2 <> 0 And SttY1 - y2 < SegmentAng Then
+                                ElseIf SttX1 - x2 <> 0 And SttY1 - y2 < SegmentLngth Then
                                     If ((StV >= EnAng And StV <= StAng) Or (StV + PI * 2 >= EnAng And StV + PI * 2 <= StAng)) And (DXF_LNG1(2) - x2) / (SttX1 - x2) >= 0 And (DXF_LNG1(2) - x2) / (SttX1 - x2) <= 1 Then
                                         stLn1 = a - 1
                                     End If
-                                ElseIf SttX1 - x2 < SegmentAng And SttY1 - y2 <> 0 Then
+                                ElseIf SttX1 - x2 < SegmentLngth And SttY1 - y2 <> 0 Then
                                     If ((StV >= EnAng And StV <= StAng) Or (StV + PI * 2 >= EnAng And StV + PI * 2 <= StAng)) And (DXF_LNG1(3) - y2) / (SttY1 - y2) >= 0 And (DXF_LNG1(3) - y2) / (SttY1 - y2) <= 1 Then
                                         stLn1 = a - 1
                                     End If
@@ -446,11 +446,11 @@ Partial Public Class ModelWork
                                     If ((CnV >= InAng And CnV <= CnAng) Or (CnV + PI * 2 >= InAng And CnV + PI * 2 <= CnAng)) And (DXF_LNG1(0) - enPtX) / (EndtX1 - enPtX) >= 0 And (DXF_LNG1(0) - enPtX) / (EndtX1 - enPtX) <= 1 And (DXF_LNG1(1) - enPtY) / (EndtY1 - enPtY) >= 0 And (DXF_LNG1(1) - enPtY) / (EndtY1 - enPtY) <= 1 Then
                                         stLn2 = a
                                     End If
-                                ElseIf EndtX1 - enPtX <> 0 And EndtY1 - enPtY < SegmentAng Then
+                                ElseIf EndtX1 - enPtX <> 0 And EndtY1 - enPtY < SegmentLngth Then
                                     If ((CnV >= InAng And CnV <= CnAng) Or (CnV + PI * 2 >= InAng And CnV + PI * 2 <= CnAng)) And (DXF_LNG1(0) - enPtX) / (EndtX1 - enPtX) >= 0 And (DXF_LNG1(0) - enPtX) / (EndtX1 - enPtX) <= 1 Then
                                         stLn2 = a
                                     End If
-                                ElseIf EndtX1 - enPtX < SegmentAng And EndtY1 - enPtY <> 0 Then
+                                ElseIf EndtX1 - enPtX < SegmentLngth And EndtY1 - enPtY <> 0 Then
                                     If ((CnV >= InAng And CnV <= CnAng) Or (CnV + PI * 2 >= InAng And CnV + PI * 2 <= CnAng)) And (DXF_LNG1(1) - enPtY) / (EndtY1 - enPtY) >= 0 And (DXF_LNG1(1) - enPtY) / (EndtY1 - enPtY) <= 1 Then
                                         stLn2 = a
                                     End If
@@ -505,17 +505,17 @@ Partial Public Class ModelWork
 
             ' Abs makes the winding direction irrelevant; ties keep the earlier start because the
             ' test is strict.
-            If AreaC > Ang Then
-                Ang = AreaC
+            If AreaC > MaxArea Then
+                MaxArea = AreaC
                 ' The rotated original edges are stored with the offset edges so both stay indexed
                 ' from the same start edge.
-                ReDim streine2(UBound(stLineM))
+                ReDim stLineMMax(UBound(stLineM))
                 ReDim KinrinMax(UBound(stLineM))
                 For Lnn As Integer = 0 To UBound(stLineM)
-                    streine2(Lnn).stPoint.ptX = stLineM(Lnn).stPoint.ptX
-                    streine2(Lnn).stPoint.ptY = stLineM(Lnn).stPoint.ptY
-                    streine2(Lnn).enPoint.ptX = stLineM(Lnn).enPoint.ptX
-                    streine2(Lnn).enPoint.ptY = stLineM(Lnn).enPoint.ptY
+                    stLineMMax(Lnn).stPoint.ptX = stLineM(Lnn).stPoint.ptX
+                    stLineMMax(Lnn).stPoint.ptY = stLineM(Lnn).stPoint.ptY
+                    stLineMMax(Lnn).enPoint.ptX = stLineM(Lnn).enPoint.ptX
+                    stLineMMax(Lnn).enPoint.ptY = stLineM(Lnn).enPoint.ptY
 
                     KinrinMax(Lnn).stPoint.ptX = Kinrin(Lnn).stPoint.ptX
                     KinrinMax(Lnn).stPoint.ptY = Kinrin(Lnn).stPoint.ptY
@@ -531,7 +531,7 @@ Partial Public Class ModelWork
         ReDim Kinrin(0)
         ' After the loop stLineM and Kinrin hold the edges of the start that gave the largest
         ' area.
-        stLineM = streine2
+        stLineM = stLineMMax
         Kinrin = KinrinMax
 
         ''縮退データをもつKinrinが作成された

@@ -10,7 +10,7 @@ Partial Public Class ModelWork
     ''' line or stRoadCntr entry.
     ''' </summary>
     Public Sub MinashiSenSyousai(BsMode As Integer)
-        Dim i, j, k, NomalNum, AreaNum, WorkNum As Integer
+        Dim i, j, k, NormalNum, AreaNum, WorkNum As Integer
         Dim sx, sy, ex, ey As Double
         Dim lx1, ly1, lx2, ly2 As Double
         Dim rx1, ry1, rx2, ry2 As Double
@@ -21,18 +21,18 @@ Partial Public Class ModelWork
         Dim WorkPoint() As Double
         ReDim WorkPoint(3)
 
-        NomalNum = UBound(Hairetsu.iNewLine)
+        NormalNum = UBound(Hairetsu.iNewLine)
 
         ' Indexed by segment, and set only for segments that need splitting.
-        Dim FirstPoint(NomalNum) As Hairetsu.Point
-        Dim KousaArea(NomalNum) As Integer
+        Dim FirstPoint(NormalNum) As Hairetsu.Point
+        Dim KousaArea(NormalNum) As Integer
 
-        ReDim Hairetsu.stNewCLine(NomalNum)
+        ReDim Hairetsu.stNewCLine(NormalNum)
         ReDim Hairetsu.stRoadCntr(UBound(Hairetsu.stRoadType))
 
         AreaNum = 0
         WorkNum = 0
-        For i = 0 To NomalNum
+        For i = 0 To NormalNum
             '法面始点　ヘアレットの境界線　両側始点　及び　法面交点　をJJCLから読み取り
             If Hairetsu.iBorderCP(i) = 1 Then
                 Hairetsu.stNewCLine(i) = Hairetsu.iNewLine(i)
@@ -217,17 +217,17 @@ Subexit:
         ' Trims stRoadCntr to the number of matches recorded.
         ReDim Preserve Hairetsu.stRoadCntr(AreaNum - 1)
 
-        NomalNum = UBound(Hairetsu.stNewCLine)
+        NormalNum = UBound(Hairetsu.stNewCLine)
 
         ' Each segment flagged in KousaArea becomes two lines, so WorkNum extra slots are needed.
-        ReDim Hairetsu.stNewC2Line(NomalNum + WorkNum)
-        ReDim Hairetsu.iBorderC(NomalNum + WorkNum)
+        ReDim Hairetsu.stNewC2Line(NormalNum + WorkNum)
+        ReDim Hairetsu.iBorderC(NormalNum + WorkNum)
 
         k = 0
         ' k counts the splits done so far, and i + k moves later lines past the inserted halves.
         ' With three lines and a split at i=1, the output is 0, 1, 2 (second half, type 4), then 3
         ' (old i=2).
-        For i = 0 To NomalNum
+        For i = 0 To NormalNum
 
             If KousaArea(i) <> 1 Then
                 Hairetsu.stNewC2Line(i + k) = Hairetsu.stNewCLine(i)
@@ -248,16 +248,16 @@ Subexit:
         Next i
 
 
-        NomalNum = UBound(Hairetsu.stNewC2Line)
+        NormalNum = UBound(Hairetsu.stNewC2Line)
 
-        ReDim Hairetsu.stNewC3Line(NomalNum)
+        ReDim Hairetsu.stNewC3Line(NormalNum)
 
         k = 0
         j = 0
         i=0
         ' Drops lines whose border type is 3. WorkNum is reused as the loop variable because its
         ' split count is no longer needed after the ReDim above.
-        For WorkNum = 0 To NomalNum
+        For WorkNum = 0 To NormalNum
             If Hairetsu.iBorderC(WorkNum) <> 3 Then
                 Hairetsu.stNewC3Line(k) = Hairetsu.stNewC2Line(WorkNum)
                 k += 1
@@ -277,9 +277,9 @@ Subexit:
             Exit Sub
         End If
 
-        NomalNum = UBound(Hairetsu.stRoadType)
+        NormalNum = UBound(Hairetsu.stRoadType)
         ' RoadWNum receives the upper bound, not the count.
-        NewTextWork.RoadWNum = NomalNum
+        NewTextWork.RoadWNum = NormalNum
         NewTextWork.RoadWBoundary()
 
         For i = 0 To UBound(Hairetsu.stRoadType)

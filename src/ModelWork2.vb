@@ -1301,7 +1301,7 @@ Module ModelWork2
         Dim J, K, L, Cnt, iKMax, JKMAX, flg As Integer
         Dim ptX, ptY, ptXa, ptYa, ptXb, ptYb, ptXc, ptYc As Double
         Dim SQInterior, SqInterior2, SQAreaMin As Double
-        Dim ptXY, SQAreaMinAngel, ptXJkg, ptYJkg As Double
+        Dim ptXY, MaxPtXY, ptXJkg, ptYJkg As Double
         Dim MinJ As Integer
 
         Dim stKouhoMin As New List(Of Integer)
@@ -1342,7 +1342,7 @@ Module ModelWork2
                         If SQAreaMin = 1 Then
 
                             SQAreaMin = 0
-                            SQAreaMinAngel = 0
+                            MaxPtXY = 0
                             ' Candidates are taken farthest from the origin first, skipping
                             ' vertices already tried this round in stKouhoMin. A vertex strictly
                             ' farthest from a point lies on the convex hull, so the first
@@ -1352,8 +1352,8 @@ Module ModelWork2
                                     ptX = stStrtPoly(K).ptX
                                     ptY = stStrtPoly(K).ptY
                                     ptXY = ptX ^ 2 + ptY ^ 2
-                                    If SQAreaMinAngel < ptXY Then
-                                        SQAreaMinAngel = ptXY
+                                    If MaxPtXY < ptXY Then
+                                        MaxPtXY = ptXY
 
                                         MinJ = K
                                     End If

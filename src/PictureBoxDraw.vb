@@ -266,7 +266,7 @@ Public Class PictureBoxDraw
     Public Sub PositionMake()
 
         Dim Sx As Double, Sy As Double, Ex As Double, Ey As Double      '線分の始点と終点
-        Dim SMX, SMY, BigX, BigY As Single    '北西及び北東
+        Dim MaxX, MaxY, MinX, MinY As Single    '北西及び北東
         Dim MargineX As Single, MargineY As Single
 
         Dim i As Integer                '汎用カウンタ
@@ -275,12 +275,10 @@ Public Class PictureBoxDraw
         ' Half sizes are kept for SizeChng, so a resized picture box needs PositionMake again.
         PBX = MyPictureBox.Width / 2   'PictureBox幅半分
         PBY = MyPictureBox.Height / 2  'PictureBox高半分
-        ' Despite the names, SMX and SMY collect the maximum and BigX and BigY the minimum,
-        ' starting from opposite sentinels.
-        SMX = -1000000000      'SMXに最小値を代入
-        BigY = 1000000000
-        BigX = 1000000000
-        SMY = -1000000000
+        MaxX = -1000000000      'MaxXに最小値を代入
+        MinY = 1000000000
+        MinX = 1000000000
+        MaxY = -1000000000
 
         LineNum2 = UBound(stLine)
         For i = 0 To LineNum2
@@ -295,37 +293,37 @@ Public Class PictureBoxDraw
             Dim vsy As Single = Sy
             Dim vex As Single = Ex
             Dim vey As Single = Ey
-            If SMX < vsx Then
-                SMX = vsx
+            If MaxX < vsx Then
+                MaxX = vsx
             End If
-            If SMX < vex Then
-                SMX = vex
+            If MaxX < vex Then
+                MaxX = vex
             End If
-            If BigX > vsx Then
-                BigX = vsx
+            If MinX > vsx Then
+                MinX = vsx
             End If
-            If BigX > vex Then
-                BigX = vex
+            If MinX > vex Then
+                MinX = vex
             End If
-            If SMY < vsy Then
-                SMY = vsy
+            If MaxY < vsy Then
+                MaxY = vsy
             End If
-            If SMY < vey Then
-                SMY = vey
+            If MaxY < vey Then
+                MaxY = vey
             End If
-            If BigY > vsy Then
-                BigY = vsy
+            If MinY > vsy Then
+                MinY = vsy
             End If
-            If BigY > vey Then
-                BigY = vey
+            If MinY > vey Then
+                MinY = vey
             End If
         Next
-        AvX = (SMX + BigX) / 2      'X軸の中央位置
-        AvY = (SMY + BigY) / 2      'Y軸の中央位置
+        AvX = (MaxX + MinX) / 2      'X軸の中央位置
+        AvY = (MaxY + MinY) / 2      'Y軸の中央位置
         ' World units per pixel needed to fit. Example: 12000 units across a 400 pixel box gives
         ' 30.
-        MargineX = (SMX - BigX) / (PBX * 2)   'X方位の倍率
-        MargineY = (SMY - BigY) / (PBY * 2)   'Y方位の倍率
+        MargineX = (MaxX - MinX) / (PBX * 2)   'X方位の倍率
+        MargineY = (MaxY - MinY) / (PBY * 2)   'Y方位の倍率
         If MargineX > MargineY Then  'SclIにMargineX とYの大きい方の値を代入
             SclI = MargineX
         Else

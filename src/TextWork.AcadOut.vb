@@ -23,8 +23,7 @@ Partial Public Class TextWork
         Dim Ang1, ArcAng1, ArcAng2 As Double
         Dim arcCnt, dist, divNum As Double
         Dim er3MidX(), er3MidY() As Double
-        ' Radian holds π, not one radian, because Atan(1) is π/4.
-        Dim Radian As Double = Math.Atan(1) * 4
+        Dim PI As Double = Math.Atan(1) * 4
         Dim i, j, k, sameFlg, arcFlg As Integer
         Dim Radius As Integer
         Dim res As String
@@ -290,31 +289,31 @@ Partial Public Class TextWork
                             End If
 
                             ' This is a hand-built arctangent. The axis cases avoid dividing by
-                            ' zero, and Atan + Radian covers HenA < 0. The result points the same
+                            ' zero, and Atan + PI covers HenA < 0. The result points the same
                             ' way as Math.Atan2(HenO, HenA) but can differ from it by 2π. After
                             ' the flip above, HenA < 0 remains only for steep up-left directions.
                             If HenA = 0 And HenO = 0 Then
                                 Ang1 = 0
                             ElseIf HenA = 0 And HenO > 0 Then
-                                Ang1 = Radian / 2
+                                Ang1 = PI / 2
                             ElseIf HenA = 0 And HenO < 0 Then
-                                Ang1 = (Radian / 2) * -1
+                                Ang1 = (PI / 2) * -1
                             ElseIf HenO = 0 And HenA > 0 Then
                                 Ang1 = 0
                             ElseIf HenO = 0 And HenA < 0 Then
-                                Ang1 = Radian
+                                Ang1 = PI
                             Else
                                 Ang1 = Math.Atan(HenO / HenA)
                                 If HenO < 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO < 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 ElseIf HenO > 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO > 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 Else
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 End If
                             End If
 
@@ -430,25 +429,25 @@ Partial Public Class TextWork
                             If HenA = 0 And HenO = 0 Then
                                 Ang1 = 0
                             ElseIf HenA = 0 And HenO > 0 Then
-                                Ang1 = Radian / 2
+                                Ang1 = PI / 2
                             ElseIf HenA = 0 And HenO < 0 Then
-                                Ang1 = (Radian / 2) * -1
+                                Ang1 = (PI / 2) * -1
                             ElseIf HenO = 0 And HenA > 0 Then
                                 Ang1 = 0
                             ElseIf HenO = 0 And HenA < 0 Then
-                                Ang1 = Radian
+                                Ang1 = PI
                             Else
                                 Ang1 = Math.Atan(HenO / HenA)
                                 If HenO < 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO < 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 ElseIf HenO > 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO > 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 Else
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 End If
                             End If
 
@@ -908,25 +907,25 @@ Partial Public Class TextWork
                             If HenA = 0 And HenO = 0 Then
                                 Ang1 = 0
                             ElseIf HenA = 0 And HenO > 0 Then
-                                Ang1 = Radian / 2
+                                Ang1 = PI / 2
                             ElseIf HenA = 0 And HenO < 0 Then
-                                Ang1 = (Radian / 2) * -1
+                                Ang1 = (PI / 2) * -1
                             ElseIf HenO = 0 And HenA > 0 Then
                                 Ang1 = 0
                             ElseIf HenO = 0 And HenA < 0 Then
-                                Ang1 = Radian
+                                Ang1 = PI
                             Else
                                 Ang1 = Math.Atan(HenO / HenA)
                                 If HenO < 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO < 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 ElseIf HenO > 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO > 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 Else
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 End If
                             End If
 
@@ -1054,25 +1053,25 @@ Partial Public Class TextWork
                             If HenA = 0 And HenO = 0 Then
                                 Ang1 = 0
                             ElseIf HenA = 0 And HenO > 0 Then
-                                Ang1 = Radian / 2
+                                Ang1 = PI / 2
                             ElseIf HenA = 0 And HenO < 0 Then
-                                Ang1 = (Radian / 2) * -1
+                                Ang1 = (PI / 2) * -1
                             ElseIf HenO = 0 And HenA > 0 Then
                                 Ang1 = 0
                             ElseIf HenO = 0 And HenA < 0 Then
-                                Ang1 = Radian
+                                Ang1 = PI
                             Else
                                 Ang1 = Math.Atan(HenO / HenA)
                                 If HenO < 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO < 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 ElseIf HenO > 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO > 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 Else
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 End If
                             End If
 
@@ -1101,7 +1100,7 @@ Partial Public Class TextWork
         ' Radius 5000 matches the 5 m offset, so each arc joins the end of one 5 m line to the
         ' start of the next, around the boundary corner.
         If EnshowFlg = 0 Then
-            Radian = Math.Atan(1) * 4
+            PI = Math.Atan(1) * 4
             Radius = 5000
             arcCnt = 0
             For i = 0 To UBound(stLine5) - 1
@@ -1128,50 +1127,50 @@ Partial Public Class TextWork
                 ' ArcAng1 keeps the previous corner's value.
                 If Math.Abs(rx - cenX) < 0.1 Then
                     If ry > cenY Then
-                        ArcAng1 = Radian * 0.5
+                        ArcAng1 = PI * 0.5
                     ElseIf ry < cenY Then
-                        ArcAng1 = Radian * 0.5 + Radian
+                        ArcAng1 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ry - cenY) < 0.1 Then
                     If rx > cenX Then
                         ArcAng1 = 0
                     ElseIf rx < cenX Then
-                        ArcAng1 = Radian
+                        ArcAng1 = PI
                     End If
                 Else
                     ' Worked example: an offset of (-3, 4) from the centre gives Abs(Atan(-4/3)) ≈
                     ' 0.927. The point is in the second quadrant, so ArcAng1 = π - 0.927 ≈ 2.214.
                     ArcAng1 = Math.Abs(Math.Atan((ry - cenY) / (rx - cenX)))
                     If rx - cenX < 0 And ry - cenY >= 0 Then
-                        ArcAng1 = Radian - ArcAng1
+                        ArcAng1 = PI - ArcAng1
                     ElseIf rx - cenX >= 0 And ry - cenY < 0 Then
-                        ArcAng1 = Radian * 2 - ArcAng1
+                        ArcAng1 = PI * 2 - ArcAng1
                     ElseIf rx - cenX < 0 And ry - cenY < 0 Then
-                        ArcAng1 = ArcAng1 + Radian
+                        ArcAng1 = ArcAng1 + PI
                     End If
                 End If
                 ' Same quadrant mapping for the next line's start point, giving the other end of
                 ' the arc.
                 If Math.Abs(tx - cenX) < 0.1 Then
                     If ty > cenY Then
-                        ArcAng2 = Radian * 0.5
+                        ArcAng2 = PI * 0.5
                     ElseIf ty < cenY Then
-                        ArcAng2 = Radian * 0.5 + Radian
+                        ArcAng2 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ty - cenY) < 0.1 Then
                     If tx > cenX Then
                         ArcAng2 = 0
                     ElseIf tx < cenX Then
-                        ArcAng2 = Radian
+                        ArcAng2 = PI
                     End If
                 Else
                     ArcAng2 = Math.Abs(Math.Atan((ty - cenY) / (tx - cenX)))
                     If tx - cenX < 0 And ty - cenY >= 0 Then
-                        ArcAng2 = Radian - ArcAng2
+                        ArcAng2 = PI - ArcAng2
                     ElseIf tx - cenX >= 0 And ty - cenY < 0 Then
-                        ArcAng2 = Radian * 2 - ArcAng2
+                        ArcAng2 = PI * 2 - ArcAng2
                     ElseIf tx - cenX < 0 And ty - cenY < 0 Then
-                        ArcAng2 = ArcAng2 + Radian
+                        ArcAng2 = ArcAng2 + PI
                     End If
                 End If
                 PtCircle(0) = cenX
@@ -1199,46 +1198,46 @@ Partial Public Class TextWork
             Else
                 If Math.Abs(rx - cenX) < 0.1 Then
                     If ry > cenY Then
-                        ArcAng1 = Radian * 0.5
+                        ArcAng1 = PI * 0.5
                     ElseIf ry < cenY Then
-                        ArcAng1 = Radian * 0.5 + Radian
+                        ArcAng1 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ry - cenY) < 0.1 Then
                     If rx > cenX Then
                         ArcAng1 = 0
                     ElseIf rx < cenX Then
-                        ArcAng1 = Radian
+                        ArcAng1 = PI
                     End If
                 Else
                     ArcAng1 = Math.Abs(Math.Atan((ry - cenY) / (rx - cenX)))
                     If rx - cenX < 0 And ry - cenY >= 0 Then
-                        ArcAng1 = Radian - ArcAng1
+                        ArcAng1 = PI - ArcAng1
                     ElseIf rx - cenX >= 0 And ry - cenY < 0 Then
-                        ArcAng1 = Radian * 2 - ArcAng1
+                        ArcAng1 = PI * 2 - ArcAng1
                     ElseIf rx - cenX < 0 And ry - cenY < 0 Then
-                        ArcAng1 = ArcAng1 + Radian
+                        ArcAng1 = ArcAng1 + PI
                     End If
                 End If
                 If Math.Abs(tx - cenX) < 0.1 Then
                     If ty > cenY Then
-                        ArcAng2 = Radian * 0.5
+                        ArcAng2 = PI * 0.5
                     ElseIf ty < cenY Then
-                        ArcAng2 = Radian * 0.5 + Radian
+                        ArcAng2 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ty - cenY) < 0.1 Then
                     If tx > cenX Then
                         ArcAng2 = 0
                     ElseIf tx < cenX Then
-                        ArcAng2 = Radian
+                        ArcAng2 = PI
                     End If
                 Else
                     ArcAng2 = Math.Abs(Math.Atan((ty - cenY) / (tx - cenX)))
                     If tx - cenX < 0 And ty - cenY >= 0 Then
-                        ArcAng2 = Radian - ArcAng2
+                        ArcAng2 = PI - ArcAng2
                     ElseIf tx - cenX >= 0 And ty - cenY < 0 Then
-                        ArcAng2 = Radian * 2 - ArcAng2
+                        ArcAng2 = PI * 2 - ArcAng2
                     ElseIf tx - cenX < 0 And ty - cenY < 0 Then
-                        ArcAng2 = ArcAng2 + Radian
+                        ArcAng2 = ArcAng2 + PI
                     End If
                 End If
                 PtCircle(0) = cenX
@@ -1273,46 +1272,46 @@ Partial Public Class TextWork
                 End If
                 If Math.Abs(rx - cenX) < 0.1 Then
                     If ry > cenY Then
-                        ArcAng1 = Radian * 0.5
+                        ArcAng1 = PI * 0.5
                     ElseIf ry < cenY Then
-                        ArcAng1 = Radian * 0.5 + Radian
+                        ArcAng1 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ry - cenY) < 0.1 Then
                     If rx > cenX Then
                         ArcAng1 = 0
                     ElseIf rx < cenX Then
-                        ArcAng1 = Radian
+                        ArcAng1 = PI
                     End If
                 Else
                     ArcAng1 = Math.Abs(Math.Atan((ry - cenY) / (rx - cenX)))
                     If rx - cenX < 0 And ry - cenY >= 0 Then
-                        ArcAng1 = Radian - ArcAng1
+                        ArcAng1 = PI - ArcAng1
                     ElseIf rx - cenX >= 0 And ry - cenY < 0 Then
-                        ArcAng1 = Radian * 2 - ArcAng1
+                        ArcAng1 = PI * 2 - ArcAng1
                     ElseIf rx - cenX < 0 And ry - cenY < 0 Then
-                        ArcAng1 = ArcAng1 + Radian
+                        ArcAng1 = ArcAng1 + PI
                     End If
                 End If
                 If Math.Abs(tx - cenX) < 0.1 Then
                     If ty > cenY Then
-                        ArcAng2 = Radian * 0.5
+                        ArcAng2 = PI * 0.5
                     ElseIf ty < cenY Then
-                        ArcAng2 = Radian * 0.5 + Radian
+                        ArcAng2 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ty - cenY) < 0.1 Then
                     If tx > cenX Then
                         ArcAng2 = 0
                     ElseIf tx < cenX Then
-                        ArcAng2 = Radian
+                        ArcAng2 = PI
                     End If
                 Else
                     ArcAng2 = Math.Abs(Math.Atan((ty - cenY) / (tx - cenX)))
                     If tx - cenX < 0 And ty - cenY >= 0 Then
-                        ArcAng2 = Radian - ArcAng2
+                        ArcAng2 = PI - ArcAng2
                     ElseIf tx - cenX >= 0 And ty - cenY < 0 Then
-                        ArcAng2 = Radian * 2 - ArcAng2
+                        ArcAng2 = PI * 2 - ArcAng2
                     ElseIf tx - cenX < 0 And ty - cenY < 0 Then
-                        ArcAng2 = ArcAng2 + Radian
+                        ArcAng2 = ArcAng2 + PI
                     End If
                 End If
                 PtCircle(0) = cenX
@@ -1333,46 +1332,46 @@ Partial Public Class TextWork
             Else
                 If Math.Abs(rx - cenX) < 0.1 Then
                     If ry > cenY Then
-                        ArcAng1 = Radian * 0.5
+                        ArcAng1 = PI * 0.5
                     ElseIf ry < cenY Then
-                        ArcAng1 = Radian * 0.5 + Radian
+                        ArcAng1 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ry - cenY) < 0.1 Then
                     If rx > cenX Then
                         ArcAng1 = 0
                     ElseIf rx < cenX Then
-                        ArcAng1 = Radian
+                        ArcAng1 = PI
                     End If
                 Else
                     ArcAng1 = Math.Abs(Math.Atan((ry - cenY) / (rx - cenX)))
                     If rx - cenX < 0 And ry - cenY >= 0 Then
-                        ArcAng1 = Radian - ArcAng1
+                        ArcAng1 = PI - ArcAng1
                     ElseIf rx - cenX >= 0 And ry - cenY < 0 Then
-                        ArcAng1 = Radian * 2 - ArcAng1
+                        ArcAng1 = PI * 2 - ArcAng1
                     ElseIf rx - cenX < 0 And ry - cenY < 0 Then
-                        ArcAng1 = ArcAng1 + Radian
+                        ArcAng1 = ArcAng1 + PI
                     End If
                 End If
                 If Math.Abs(tx - cenX) < 0.1 Then
                     If ty > cenY Then
-                        ArcAng2 = Radian * 0.5
+                        ArcAng2 = PI * 0.5
                     ElseIf ty < cenY Then
-                        ArcAng2 = Radian * 0.5 + Radian
+                        ArcAng2 = PI * 0.5 + PI
                     End If
                 ElseIf Math.Abs(ty - cenY) < 0.1 Then
                     If tx > cenX Then
                         ArcAng2 = 0
                     ElseIf tx < cenX Then
-                        ArcAng2 = Radian
+                        ArcAng2 = PI
                     End If
                 Else
                     ArcAng2 = Math.Abs(Math.Atan((ty - cenY) / (tx - cenX)))
                     If tx - cenX < 0 And ty - cenY >= 0 Then
-                        ArcAng2 = Radian - ArcAng2
+                        ArcAng2 = PI - ArcAng2
                     ElseIf tx - cenX >= 0 And ty - cenY < 0 Then
-                        ArcAng2 = Radian * 2 - ArcAng2
+                        ArcAng2 = PI * 2 - ArcAng2
                     ElseIf tx - cenX < 0 And ty - cenY < 0 Then
-                        ArcAng2 = ArcAng2 + Radian
+                        ArcAng2 = ArcAng2 + PI
                     End If
                 End If
                 PtCircle(0) = cenX
@@ -1444,25 +1443,25 @@ Partial Public Class TextWork
                 If HenA = 0 And HenO = 0 Then
                     Ang1 = 0
                 ElseIf HenA = 0 And HenO > 0 Then
-                    Ang1 = Radian / 2
+                    Ang1 = PI / 2
                 ElseIf HenA = 0 And HenO < 0 Then
-                    Ang1 = (Radian / 2) * -1
+                    Ang1 = (PI / 2) * -1
                 ElseIf HenO = 0 And HenA > 0 Then
                     Ang1 = 0
                 ElseIf HenO = 0 And HenA < 0 Then
-                    Ang1 = Radian
+                    Ang1 = PI
                 Else
                     Ang1 = Math.Atan(HenO / HenA)
                     If HenO < 0 And HenA > 0 Then
                         Ang1 = Math.Atan(HenO / HenA)
                     ElseIf HenO < 0 And HenA < 0 Then
-                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                        Ang1 = Math.Atan(HenO / HenA) + PI
                     ElseIf HenO > 0 And HenA > 0 Then
                         Ang1 = Math.Atan(HenO / HenA)
                     ElseIf HenO > 0 And HenA < 0 Then
-                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                        Ang1 = Math.Atan(HenO / HenA) + PI
                     Else
-                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                        Ang1 = Math.Atan(HenO / HenA) + PI
                     End If
                 End If
 
@@ -1521,25 +1520,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -1596,25 +1595,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -1672,25 +1671,25 @@ Partial Public Class TextWork
                 If HenA = 0 And HenO = 0 Then
                     Ang1 = 0
                 ElseIf HenA = 0 And HenO > 0 Then
-                    Ang1 = Radian / 2
+                    Ang1 = PI / 2
                 ElseIf HenA = 0 And HenO < 0 Then
-                    Ang1 = (Radian / 2) * -1
+                    Ang1 = (PI / 2) * -1
                 ElseIf HenO = 0 And HenA > 0 Then
                     Ang1 = 0
                 ElseIf HenO = 0 And HenA < 0 Then
-                    Ang1 = Radian
+                    Ang1 = PI
                 Else
                     Ang1 = Math.Atan(HenO / HenA)
                     If HenO < 0 And HenA > 0 Then
                         Ang1 = Math.Atan(HenO / HenA)
                     ElseIf HenO < 0 And HenA < 0 Then
-                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                        Ang1 = Math.Atan(HenO / HenA) + PI
                     ElseIf HenO > 0 And HenA > 0 Then
                         Ang1 = Math.Atan(HenO / HenA)
                     ElseIf HenO > 0 And HenA < 0 Then
-                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                        Ang1 = Math.Atan(HenO / HenA) + PI
                     Else
-                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                        Ang1 = Math.Atan(HenO / HenA) + PI
                     End If
                 End If
 
@@ -1748,25 +1747,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -1823,25 +1822,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -1926,25 +1925,25 @@ Partial Public Class TextWork
                             If HenA = 0 And HenO = 0 Then
                                 Ang1 = 0
                             ElseIf HenA = 0 And HenO > 0 Then
-                                Ang1 = Radian / 2
+                                Ang1 = PI / 2
                             ElseIf HenA = 0 And HenO < 0 Then
-                                Ang1 = (Radian / 2) * -1
+                                Ang1 = (PI / 2) * -1
                             ElseIf HenO = 0 And HenA > 0 Then
                                 Ang1 = 0
                             ElseIf HenO = 0 And HenA < 0 Then
-                                Ang1 = Radian
+                                Ang1 = PI
                             Else
                                 Ang1 = Math.Atan(HenO / HenA)
                                 If HenO < 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO < 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 ElseIf HenO > 0 And HenA > 0 Then
                                     Ang1 = Math.Atan(HenO / HenA)
                                 ElseIf HenO > 0 And HenA < 0 Then
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 Else
-                                    Ang1 = Math.Atan(HenO / HenA) + Radian
+                                    Ang1 = Math.Atan(HenO / HenA) + PI
                                 End If
                             End If
 
@@ -2007,25 +2006,25 @@ Partial Public Class TextWork
                         If HenA = 0 And HenO = 0 Then
                             Ang1 = 0
                         ElseIf HenA = 0 And HenO > 0 Then
-                            Ang1 = Radian / 2
+                            Ang1 = PI / 2
                         ElseIf HenA = 0 And HenO < 0 Then
-                            Ang1 = (Radian / 2) * -1
+                            Ang1 = (PI / 2) * -1
                         ElseIf HenO = 0 And HenA > 0 Then
                             Ang1 = 0
                         ElseIf HenO = 0 And HenA < 0 Then
-                            Ang1 = Radian
+                            Ang1 = PI
                         Else
                             Ang1 = Math.Atan(HenO / HenA)
                             If HenO < 0 And HenA > 0 Then
                                 Ang1 = Math.Atan(HenO / HenA)
                             ElseIf HenO < 0 And HenA < 0 Then
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             ElseIf HenO > 0 And HenA > 0 Then
                                 Ang1 = Math.Atan(HenO / HenA)
                             ElseIf HenO > 0 And HenA < 0 Then
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             Else
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             End If
                         End If
 
@@ -2085,25 +2084,25 @@ Partial Public Class TextWork
                         If HenA = 0 And HenO = 0 Then
                             Ang1 = 0
                         ElseIf HenA = 0 And HenO > 0 Then
-                            Ang1 = Radian / 2
+                            Ang1 = PI / 2
                         ElseIf HenA = 0 And HenO < 0 Then
-                            Ang1 = (Radian / 2) * -1
+                            Ang1 = (PI / 2) * -1
                         ElseIf HenO = 0 And HenA > 0 Then
                             Ang1 = 0
                         ElseIf HenO = 0 And HenA < 0 Then
-                            Ang1 = Radian
+                            Ang1 = PI
                         Else
                             Ang1 = Math.Atan(HenO / HenA)
                             If HenO < 0 And HenA > 0 Then
                                 Ang1 = Math.Atan(HenO / HenA)
                             ElseIf HenO < 0 And HenA < 0 Then
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             ElseIf HenO > 0 And HenA > 0 Then
                                 Ang1 = Math.Atan(HenO / HenA)
                             ElseIf HenO > 0 And HenA < 0 Then
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             Else
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             End If
                         End If
 
@@ -2198,25 +2197,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -2307,25 +2306,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -2376,9 +2375,9 @@ Partial Public Class TextWork
                 Next
             End If
 
-            ' Radian is set to π again before the arc passes; it holds the same value it was given
+            ' PI is set to π again before the arc passes; it holds the same value it was given
             ' at the start.
-            Radian = Math.Atan(1) * 4
+            PI = Math.Atan(1) * 4
 
             ' 3000-radius arcs around the corners of stLineE, joining consecutive stLineE3 sides.
             ' stLineE must be index-parallel with stLineE3.
@@ -2446,24 +2445,24 @@ Partial Public Class TextWork
                         ' Same polar-angle mapping into [0, 2π) as for the 5 m corners.
                         If Math.Abs(rx - cenX) < 0.1 Then
                             If ry > cenY Then
-                                ArcAng1 = Radian * 0.5
+                                ArcAng1 = PI * 0.5
                             ElseIf ry < cenY Then
-                                ArcAng1 = Radian * 0.5 + Radian
+                                ArcAng1 = PI * 0.5 + PI
                             End If
                         ElseIf Math.Abs(ry - cenY) < 0.1 Then
                             If rx > cenX Then
                                 ArcAng1 = 0
                             ElseIf rx < cenX Then
-                                ArcAng1 = Radian
+                                ArcAng1 = PI
                             End If
                         Else
                             ArcAng1 = Math.Abs(Math.Atan((ry - cenY) / (rx - cenX)))
                             If rx - cenX < 0 And ry - cenY >= 0 Then
-                                ArcAng1 = Radian - ArcAng1
+                                ArcAng1 = PI - ArcAng1
                             ElseIf rx - cenX >= 0 And ry - cenY < 0 Then
-                                ArcAng1 = Radian * 2 - ArcAng1
+                                ArcAng1 = PI * 2 - ArcAng1
                             ElseIf rx - cenX < 0 And ry - cenY < 0 Then
-                                ArcAng1 = ArcAng1 + Radian
+                                ArcAng1 = ArcAng1 + PI
                             End If
                         End If
                         ' When the next side's start lies on the corner centre (within 0.0001),
@@ -2472,48 +2471,48 @@ Partial Public Class TextWork
                         If Math.Abs(tx - cenX) < 0.0001 And Math.Abs(ty - cenY) < 0.0001 Then
                             If Math.Abs(textx - cenX) < 0.1 Then
                                 If texty > cenY Then
-                                    ArcAng2 = Radian * 0.5
+                                    ArcAng2 = PI * 0.5
                                 ElseIf texty < cenY Then
-                                    ArcAng2 = Radian * 0.5 + Radian
+                                    ArcAng2 = PI * 0.5 + PI
                                 End If
                             ElseIf Math.Abs(texty - cenY) < 0.1 Then
                                 If textx > cenX Then
                                     ArcAng2 = 0
                                 ElseIf textx < cenX Then
-                                    ArcAng2 = Radian
+                                    ArcAng2 = PI
                                 End If
                             Else
                                 ' Angle of the side after next, used when the next side starts on
                                 ' the centre.
                                 ArcAng2 = Math.Abs(Math.Atan((texty - cenY) / (textx - cenX)))
                                 If textx - cenX < 0 And texty - cenY >= 0 Then
-                                    ArcAng2 = Radian - ArcAng2
+                                    ArcAng2 = PI - ArcAng2
                                 ElseIf textx - cenX >= 0 And texty - cenY < 0 Then
-                                    ArcAng2 = Radian * 2 - ArcAng2
+                                    ArcAng2 = PI * 2 - ArcAng2
                                 ElseIf textx - cenX < 0 And texty - cenY < 0 Then
-                                    ArcAng2 = ArcAng2 + Radian
+                                    ArcAng2 = ArcAng2 + PI
                                 End If
                             End If
                         ElseIf Math.Abs(tx - cenX) < 0.1 Then
                             If ty > cenY Then
-                                ArcAng2 = Radian * 0.5
+                                ArcAng2 = PI * 0.5
                             ElseIf ty < cenY Then
-                                ArcAng2 = Radian * 0.5 + Radian
+                                ArcAng2 = PI * 0.5 + PI
                             End If
                         ElseIf Math.Abs(ty - cenY) < 0.1 Then
                             If tx > cenX Then
                                 ArcAng2 = 0
                             ElseIf tx < cenX Then
-                                ArcAng2 = Radian
+                                ArcAng2 = PI
                             End If
                         Else
                             ArcAng2 = Math.Abs(Math.Atan((ty - cenY) / (tx - cenX)))
                             If tx - cenX < 0 And ty - cenY >= 0 Then
-                                ArcAng2 = Radian - ArcAng2
+                                ArcAng2 = PI - ArcAng2
                             ElseIf tx - cenX >= 0 And ty - cenY < 0 Then
-                                ArcAng2 = Radian * 2 - ArcAng2
+                                ArcAng2 = PI * 2 - ArcAng2
                             ElseIf tx - cenX < 0 And ty - cenY < 0 Then
-                                ArcAng2 = ArcAng2 + Radian
+                                ArcAng2 = ArcAng2 + PI
                             End If
                         End If
                         ' ArcAng1 and ArcAng2 are reset to 0 for each corner, so a corner whose
@@ -2587,24 +2586,24 @@ Partial Public Class TextWork
                         End If
                         If Math.Abs(rx - cenX) < 0.1 Then
                             If ry > cenY Then
-                                ArcAng1 = Radian * 0.5
+                                ArcAng1 = PI * 0.5
                             ElseIf ry < cenY Then
-                                ArcAng1 = Radian * 0.5 + Radian
+                                ArcAng1 = PI * 0.5 + PI
                             End If
                         ElseIf Math.Abs(ry - cenY) < 0.1 Then
                             If rx > cenX Then
                                 ArcAng1 = 0
                             ElseIf rx < cenX Then
-                                ArcAng1 = Radian
+                                ArcAng1 = PI
                             End If
                         Else
                             ArcAng1 = Math.Abs(Math.Atan((ry - cenY) / (rx - cenX)))
                             If rx - cenX < 0 And ry - cenY >= 0 Then
-                                ArcAng1 = Radian - ArcAng1
+                                ArcAng1 = PI - ArcAng1
                             ElseIf rx - cenX >= 0 And ry - cenY < 0 Then
-                                ArcAng1 = Radian * 2 - ArcAng1
+                                ArcAng1 = PI * 2 - ArcAng1
                             ElseIf rx - cenX < 0 And ry - cenY < 0 Then
-                                ArcAng1 = ArcAng1 + Radian
+                                ArcAng1 = ArcAng1 + PI
                             End If
                         End If
                         ' The same fallback to the side after next when the next start lies on the
@@ -2612,46 +2611,46 @@ Partial Public Class TextWork
                         If Math.Abs(tx - cenX) < 0.0001 And Math.Abs(ty - cenY) < 0.0001 Then
                             If Math.Abs(textx - cenX) < 0.1 Then
                                 If texty > cenY Then
-                                    ArcAng2 = Radian * 0.5
+                                    ArcAng2 = PI * 0.5
                                 ElseIf texty < cenY Then
-                                    ArcAng2 = Radian * 0.5 + Radian
+                                    ArcAng2 = PI * 0.5 + PI
                                 End If
                             ElseIf Math.Abs(texty - cenY) < 0.1 Then
                                 If textx > cenX Then
                                     ArcAng2 = 0
                                 ElseIf textx < cenX Then
-                                    ArcAng2 = Radian
+                                    ArcAng2 = PI
                                 End If
                             Else
                                 ArcAng2 = Math.Abs(Math.Atan((texty - cenY) / (textx - cenX)))
                                 If textx - cenX < 0 And texty - cenY >= 0 Then
-                                    ArcAng2 = Radian - ArcAng2
+                                    ArcAng2 = PI - ArcAng2
                                 ElseIf textx - cenX >= 0 And texty - cenY < 0 Then
-                                    ArcAng2 = Radian * 2 - ArcAng2
+                                    ArcAng2 = PI * 2 - ArcAng2
                                 ElseIf textx - cenX < 0 And texty - cenY < 0 Then
-                                    ArcAng2 = ArcAng2 + Radian
+                                    ArcAng2 = ArcAng2 + PI
                                 End If
                             End If
                         ElseIf Math.Abs(tx - cenX) < 0.1 Then
                             If ty > cenY Then
-                                ArcAng2 = Radian * 0.5
+                                ArcAng2 = PI * 0.5
                             ElseIf ty < cenY Then
-                                ArcAng2 = Radian * 0.5 + Radian
+                                ArcAng2 = PI * 0.5 + PI
                             End If
                         ElseIf Math.Abs(ty - cenY) < 0.1 Then
                             If tx > cenX Then
                                 ArcAng2 = 0
                             ElseIf tx < cenX Then
-                                ArcAng2 = Radian
+                                ArcAng2 = PI
                             End If
                         Else
                             ArcAng2 = Math.Abs(Math.Atan((ty - cenY) / (tx - cenX)))
                             If tx - cenX < 0 And ty - cenY >= 0 Then
-                                ArcAng2 = Radian - ArcAng2
+                                ArcAng2 = PI - ArcAng2
                             ElseIf tx - cenX >= 0 And ty - cenY < 0 Then
-                                ArcAng2 = Radian * 2 - ArcAng2
+                                ArcAng2 = PI * 2 - ArcAng2
                             ElseIf tx - cenX < 0 And ty - cenY < 0 Then
-                                ArcAng2 = ArcAng2 + Radian
+                                ArcAng2 = ArcAng2 + PI
                             End If
                         End If
                         ' Both angles still at their reset value of 0 means no arc for this
@@ -2742,25 +2741,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -2929,25 +2928,25 @@ Partial Public Class TextWork
                                 If HenA = 0 And HenO = 0 Then
                                     Ang1 = 0
                                 ElseIf HenA = 0 And HenO > 0 Then
-                                    Ang1 = Radian / 2
+                                    Ang1 = PI / 2
                                 ElseIf HenA = 0 And HenO < 0 Then
-                                    Ang1 = (Radian / 2) * -1
+                                    Ang1 = (PI / 2) * -1
                                 ElseIf HenO = 0 And HenA > 0 Then
                                     Ang1 = 0
                                 ElseIf HenO = 0 And HenA < 0 Then
-                                    Ang1 = Radian
+                                    Ang1 = PI
                                 Else
                                     Ang1 = Math.Atan(HenO / HenA)
                                     If HenO < 0 And HenA > 0 Then
                                         Ang1 = Math.Atan(HenO / HenA)
                                     ElseIf HenO < 0 And HenA < 0 Then
-                                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                                        Ang1 = Math.Atan(HenO / HenA) + PI
                                     ElseIf HenO > 0 And HenA > 0 Then
                                         Ang1 = Math.Atan(HenO / HenA)
                                     ElseIf HenO > 0 And HenA < 0 Then
-                                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                                        Ang1 = Math.Atan(HenO / HenA) + PI
                                     Else
-                                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                                        Ang1 = Math.Atan(HenO / HenA) + PI
                                     End If
                                 End If
 
@@ -3065,25 +3064,25 @@ Partial Public Class TextWork
                                 If HenA = 0 And HenO = 0 Then
                                     Ang1 = 0
                                 ElseIf HenA = 0 And HenO > 0 Then
-                                    Ang1 = Radian / 2
+                                    Ang1 = PI / 2
                                 ElseIf HenA = 0 And HenO < 0 Then
-                                    Ang1 = (Radian / 2) * -1
+                                    Ang1 = (PI / 2) * -1
                                 ElseIf HenO = 0 And HenA > 0 Then
                                     Ang1 = 0
                                 ElseIf HenO = 0 And HenA < 0 Then
-                                    Ang1 = Radian
+                                    Ang1 = PI
                                 Else
                                     Ang1 = Math.Atan(HenO / HenA)
                                     If HenO < 0 And HenA > 0 Then
                                         Ang1 = Math.Atan(HenO / HenA)
                                     ElseIf HenO < 0 And HenA < 0 Then
-                                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                                        Ang1 = Math.Atan(HenO / HenA) + PI
                                     ElseIf HenO > 0 And HenA > 0 Then
                                         Ang1 = Math.Atan(HenO / HenA)
                                     ElseIf HenO > 0 And HenA < 0 Then
-                                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                                        Ang1 = Math.Atan(HenO / HenA) + PI
                                     Else
-                                        Ang1 = Math.Atan(HenO / HenA) + Radian
+                                        Ang1 = Math.Atan(HenO / HenA) + PI
                                     End If
                                 End If
 
@@ -3181,25 +3180,25 @@ Partial Public Class TextWork
                     If HenA = 0 And HenO = 0 Then
                         Ang1 = 0
                     ElseIf HenA = 0 And HenO > 0 Then
-                        Ang1 = Radian / 2
+                        Ang1 = PI / 2
                     ElseIf HenA = 0 And HenO < 0 Then
-                        Ang1 = (Radian / 2) * -1
+                        Ang1 = (PI / 2) * -1
                     ElseIf HenO = 0 And HenA > 0 Then
                         Ang1 = 0
                     ElseIf HenO = 0 And HenA < 0 Then
-                        Ang1 = Radian
+                        Ang1 = PI
                     Else
                         Ang1 = Math.Atan(HenO / HenA)
                         If HenO < 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO < 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         ElseIf HenO > 0 And HenA > 0 Then
                             Ang1 = Math.Atan(HenO / HenA)
                         ElseIf HenO > 0 And HenA < 0 Then
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         Else
-                            Ang1 = Math.Atan(HenO / HenA) + Radian
+                            Ang1 = Math.Atan(HenO / HenA) + PI
                         End If
                     End If
 
@@ -3329,25 +3328,25 @@ Partial Public Class TextWork
                         If HenA = 0 And HenO = 0 Then
                             Ang1 = 0
                         ElseIf HenA = 0 And HenO > 0 Then
-                            Ang1 = Radian / 2
+                            Ang1 = PI / 2
                         ElseIf HenA = 0 And HenO < 0 Then
-                            Ang1 = (Radian / 2) * -1
+                            Ang1 = (PI / 2) * -1
                         ElseIf HenO = 0 And HenA > 0 Then
                             Ang1 = 0
                         ElseIf HenO = 0 And HenA < 0 Then
-                            Ang1 = Radian
+                            Ang1 = PI
                         Else
                             Ang1 = Math.Atan(HenO / HenA)
                             If HenO < 0 And HenA > 0 Then
                                 Ang1 = Math.Atan(HenO / HenA)
                             ElseIf HenO < 0 And HenA < 0 Then
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             ElseIf HenO > 0 And HenA > 0 Then
                                 Ang1 = Math.Atan(HenO / HenA)
                             ElseIf HenO > 0 And HenA < 0 Then
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             Else
-                                Ang1 = Math.Atan(HenO / HenA) + Radian
+                                Ang1 = Math.Atan(HenO / HenA) + PI
                             End If
                         End If
 

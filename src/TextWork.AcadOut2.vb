@@ -22,7 +22,7 @@ Partial Public Class TextWork
         Dim adLayerPnts2(2) As Double
         ' π: Atan(1) is π/4, so the product is 3.14159…. Every rotation and arc angle below is in
         ' radians built from this value.
-        Dim Const_Renamed As Double = Math.Atan(1) * 4
+        Dim PI As Double = Math.Atan(1) * 4
 
         Dim cntR1 As Integer, cntC1 As Integer
         Dim cnt1 As Integer, cnt2 As Integer
@@ -33,7 +33,7 @@ Partial Public Class TextWork
         Dim Xend1 As Double, Yend1 As Double, Xend2 As Double, Yend2 As Double
         Dim dX As Double, dY As Double
 
-        Dim ElseX As Double, OutsideX As Double, ElbowX As Double, ElseY As Double, OutsideY As Double, ElbowY As Double
+        Dim CenterX As Double, OutsideX As Double, ElbowX As Double, CenterY As Double, OutsideY As Double, ElbowY As Double
 
         Dim TextCenterX As Double, TextCenterY As Double
         Dim dAtanDk As Double
@@ -209,13 +209,13 @@ Partial Public Class TextWork
                             If dX = 0 And dY = 0 Then
                                 dAtanDk = 0
                             ElseIf dX = 0 And dY > 0 Then
-                                dAtanDk = Const_Renamed / 2
+                                dAtanDk = PI / 2
                             ElseIf dX = 0 And dY < 0 Then
-                                dAtanDk = Const_Renamed / 2 * -1
+                                dAtanDk = PI / 2 * -1
                             ElseIf dY = 0 And dX > 0 Then
                                 dAtanDk = 0
                             ElseIf dY = 0 And dX < 0 Then
-                                dAtanDk = Const_Renamed
+                                dAtanDk = PI
                             Else
                                 ' Neither component is zero here, so dY / dX cannot divide by
                                 ' zero. After the reversal above, dX < 0 can only occur with dY >
@@ -227,13 +227,13 @@ Partial Public Class TextWork
                                 If dY < 0 And dX > 0 Then
                                     dAtanDk = Math.Atan(dY / dX)
                                 ElseIf dY < 0 And dX < 0 Then
-                                    dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                    dAtanDk = Math.Atan(dY / dX) + PI
                                 ElseIf dY > 0 And dX > 0 Then
                                     dAtanDk = Math.Atan(dY / dX)
                                 ElseIf dY > 0 And dX < 0 Then
-                                    dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                    dAtanDk = Math.Atan(dY / dX) + PI
                                 Else
-                                    dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                    dAtanDk = Math.Atan(dY / dX) + PI
                                 End If
 
                             End If
@@ -418,26 +418,26 @@ CopyDstncSt:            '壁面後退距離表記用
                                     If dX = 0 And dY = 0 Then
                                         dAtanDk = 0
                                     ElseIf dX = 0 And dY > 0 Then
-                                        dAtanDk = Const_Renamed / 2
+                                        dAtanDk = PI / 2
                                     ElseIf dX = 0 And dY < 0 Then
-                                        dAtanDk = Const_Renamed / 2 * -1
+                                        dAtanDk = PI / 2 * -1
                                     ElseIf dY = 0 And dX > 0 Then
                                         dAtanDk = 0
                                     ElseIf dY = 0 And dX < 0 Then
-                                        dAtanDk = Const_Renamed
+                                        dAtanDk = PI
                                     Else
                                         dAtanDk = Math.Atan(dY / dX)
 
                                         If dY < 0 And dX > 0 Then
                                             dAtanDk = Math.Atan(dY / dX)
                                         ElseIf dY < 0 And dX < 0 Then
-                                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                            dAtanDk = Math.Atan(dY / dX) + PI
                                         ElseIf dY > 0 And dX > 0 Then
                                             dAtanDk = Math.Atan(dY / dX)
                                         ElseIf dY > 0 And dX < 0 Then
-                                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                            dAtanDk = Math.Atan(dY / dX) + PI
                                         Else
-                                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                            dAtanDk = Math.Atan(dY / dX) + PI
                                         End If
 
                                     End If
@@ -627,26 +627,26 @@ CopyDstncSt:            '壁面後退距離表記用
                                     If dX = 0 And dY = 0 Then
                                         dAtanDk = 0
                                     ElseIf dX = 0 And dY > 0 Then
-                                        dAtanDk = Const_Renamed / 2
+                                        dAtanDk = PI / 2
                                     ElseIf dX = 0 And dY < 0 Then
-                                        dAtanDk = Const_Renamed / 2 * -1
+                                        dAtanDk = PI / 2 * -1
                                     ElseIf dY = 0 And dX > 0 Then
                                         dAtanDk = 0
                                     ElseIf dY = 0 And dX < 0 Then
-                                        dAtanDk = Const_Renamed
+                                        dAtanDk = PI
                                     Else
                                         dAtanDk = Math.Atan(dY / dX)
 
                                         If dY < 0 And dX > 0 Then
                                             dAtanDk = Math.Atan(dY / dX)
                                         ElseIf dY < 0 And dX < 0 Then
-                                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                            dAtanDk = Math.Atan(dY / dX) + PI
                                         ElseIf dY > 0 And dX > 0 Then
                                             dAtanDk = Math.Atan(dY / dX)
                                         ElseIf dY > 0 And dX < 0 Then
-                                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                            dAtanDk = Math.Atan(dY / dX) + PI
                                         Else
-                                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                            dAtanDk = Math.Atan(dY / dX) + PI
                                         End If
 
                                     End If
@@ -750,26 +750,26 @@ CopyDstncSt:            '壁面後退距離表記用
                     If dX = 0 And dY = 0 Then
                         dAtanDk = 0
                     ElseIf dX = 0 And dY > 0 Then
-                        dAtanDk = Const_Renamed / 2
+                        dAtanDk = PI / 2
                     ElseIf dX = 0 And dY < 0 Then
-                        dAtanDk = Const_Renamed / 2 * -1
+                        dAtanDk = PI / 2 * -1
                     ElseIf dY = 0 And dX > 0 Then
                         dAtanDk = 0
                     ElseIf dY = 0 And dX < 0 Then
-                        dAtanDk = Const_Renamed
+                        dAtanDk = PI
                     Else
                         dAtanDk = Math.Atan(dY / dX)
 
                         If dY < 0 And dX > 0 Then
                             dAtanDk = Math.Atan(dY / dX)
                         ElseIf dY < 0 And dX < 0 Then
-                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                            dAtanDk = Math.Atan(dY / dX) + PI
                         ElseIf dY > 0 And dX > 0 Then
                             dAtanDk = Math.Atan(dY / dX)
                         ElseIf dY > 0 And dX < 0 Then
-                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                            dAtanDk = Math.Atan(dY / dX) + PI
                         Else
-                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                            dAtanDk = Math.Atan(dY / dX) + PI
                         End If
 
                     End If
@@ -932,26 +932,26 @@ CopyDstncSt:            '壁面後退距離表記用
                                 If dX = 0 And dY = 0 Then
                                     dAtanDk = 0
                                 ElseIf dX = 0 And dY > 0 Then
-                                    dAtanDk = Const_Renamed / 2
+                                    dAtanDk = PI / 2
                                 ElseIf dX = 0 And dY < 0 Then
-                                    dAtanDk = Const_Renamed / 2 * -1
+                                    dAtanDk = PI / 2 * -1
                                 ElseIf dY = 0 And dX > 0 Then
                                     dAtanDk = 0
                                 ElseIf dY = 0 And dX < 0 Then
-                                    dAtanDk = Const_Renamed
+                                    dAtanDk = PI
                                 Else
                                     dAtanDk = Math.Atan(dY / dX)
 
                                     If dY < 0 And dX > 0 Then
                                         dAtanDk = Math.Atan(dY / dX)
                                     ElseIf dY < 0 And dX < 0 Then
-                                        dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                        dAtanDk = Math.Atan(dY / dX) + PI
                                     ElseIf dY > 0 And dX > 0 Then
                                         dAtanDk = Math.Atan(dY / dX)
                                     ElseIf dY > 0 And dX < 0 Then
-                                        dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                        dAtanDk = Math.Atan(dY / dX) + PI
                                     Else
-                                        dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                        dAtanDk = Math.Atan(dY / dX) + PI
                                     End If
 
                                 End If
@@ -999,8 +999,8 @@ CopyDstncSt:            '壁面後退距離表記用
 
                     ' The arc is centred on the end of stLineM(cntR1) and joins the end of this
                     ' Kinrin line to the start of the next one.
-                    ElseX = stLineM(cntR1).enPoint.ptX
-                    ElseY = stLineM(cntR1).enPoint.ptY
+                    CenterX = stLineM(cntR1).enPoint.ptX
+                    CenterY = stLineM(cntR1).enPoint.ptY
                     OutsideX = Kinrin(cntR1).enPoint.ptX
                     OutsideY = Kinrin(cntR1).enPoint.ptY
                     ElbowX = Kinrin(cntR1 + 1).stPoint.ptX
@@ -1023,76 +1023,76 @@ CopyDstncSt:            '壁面後退距離表記用
                     ' Atan is moved into its quadrant. Example: an offset of (-3, 4) gives Atan(4
                     ' / 3) = 0.927, which falls in quadrant II, so 3.142 - 0.927 = 2.214 rad
                     ' (126.87°).
-                    If Math.Abs(OutsideX - ElseX) < 0.1 Then
+                    If Math.Abs(OutsideX - CenterX) < 0.1 Then
 
-                        If OutsideY > ElseY Then
-                            AngleA = Const_Renamed * 0.5
-                        ElseIf OutsideY < ElseY Then
-                            AngleA = Const_Renamed * 0.5 + Const_Renamed
+                        If OutsideY > CenterY Then
+                            AngleA = PI * 0.5
+                        ElseIf OutsideY < CenterY Then
+                            AngleA = PI * 0.5 + PI
                         End If
 
-                    ElseIf Math.Abs(OutsideY - ElseY) < 0.1 Then
+                    ElseIf Math.Abs(OutsideY - CenterY) < 0.1 Then
 
-                        If OutsideX > ElseX Then
+                        If OutsideX > CenterX Then
                             AngleA = 0
-                        ElseIf OutsideX < ElseX Then
-                            AngleA = Const_Renamed
+                        ElseIf OutsideX < CenterX Then
+                            AngleA = PI
                         End If
 
                     Else
 
-                        AngleA = Math.Abs(Math.Atan((OutsideY - ElseY) / (OutsideX - ElseX)))
+                        AngleA = Math.Abs(Math.Atan((OutsideY - CenterY) / (OutsideX - CenterX)))
 
-                        If OutsideX - ElseX < 0 And OutsideY - ElseY >= 0 Then
+                        If OutsideX - CenterX < 0 And OutsideY - CenterY >= 0 Then
 
-                            AngleA = Const_Renamed - AngleA
+                            AngleA = PI - AngleA
 
-                        ElseIf OutsideX - ElseX >= 0 And OutsideY - ElseY < 0 Then
+                        ElseIf OutsideX - CenterX >= 0 And OutsideY - CenterY < 0 Then
 
-                            AngleA = Const_Renamed * 2 - AngleA
+                            AngleA = PI * 2 - AngleA
 
-                        ElseIf OutsideX - ElseX < 0 And OutsideY - ElseY < 0 Then
+                        ElseIf OutsideX - CenterX < 0 And OutsideY - CenterY < 0 Then
 
-                            AngleA = AngleA + Const_Renamed
+                            AngleA = AngleA + PI
 
                         End If
 
                     End If
 
                     ' Same mapping as for AngleA, applied to the start of the next line.
-                    If Math.Abs(ElbowX - ElseX) < 0.1 Then
+                    If Math.Abs(ElbowX - CenterX) < 0.1 Then
 
-                        If ElbowY > ElseY Then
-                            AngleB = Const_Renamed * 0.5
-                        ElseIf ElbowY < ElseY Then
-                            AngleB = Const_Renamed * 0.5 + Const_Renamed
+                        If ElbowY > CenterY Then
+                            AngleB = PI * 0.5
+                        ElseIf ElbowY < CenterY Then
+                            AngleB = PI * 0.5 + PI
                         End If
 
-                    ElseIf Math.Abs(ElbowY - ElseY) < 0.1 Then
+                    ElseIf Math.Abs(ElbowY - CenterY) < 0.1 Then
 
-                        If ElbowX > ElseX Then
+                        If ElbowX > CenterX Then
                             AngleB = 0
-                        ElseIf ElbowX < ElseX Then
-                            AngleB = Const_Renamed
+                        ElseIf ElbowX < CenterX Then
+                            AngleB = PI
                         End If
 
                     Else
 
-                        AngleB = Math.Abs(Math.Atan((ElbowY - ElseY) / (ElbowX - ElseX)))
+                        AngleB = Math.Abs(Math.Atan((ElbowY - CenterY) / (ElbowX - CenterX)))
 
-                        If ElbowX - ElseX < 0 And ElbowY - ElseY >= 0 Then
-                            AngleB = Const_Renamed - AngleB
-                        ElseIf ElbowX - ElseX >= 0 And ElbowY - ElseY < 0 Then
-                            AngleB = Const_Renamed * 2 - AngleB
-                        ElseIf ElbowX - ElseX < 0 And ElbowY - ElseY < 0 Then
-                            AngleB = AngleB + Const_Renamed
+                        If ElbowX - CenterX < 0 And ElbowY - CenterY >= 0 Then
+                            AngleB = PI - AngleB
+                        ElseIf ElbowX - CenterX >= 0 And ElbowY - CenterY < 0 Then
+                            AngleB = PI * 2 - AngleB
+                        ElseIf ElbowX - CenterX < 0 And ElbowY - CenterY < 0 Then
+                            AngleB = AngleB + PI
                         End If
 
                     End If
 
                     'AutoCAD
-                    adDPoints(0) = ElseX
-                    adDPoints(1) = ElseY
+                    adDPoints(0) = CenterX
+                    adDPoints(1) = CenterY
                     adDPoints(2) = 0
                     ' AutoCAD sweeps an arc counter-clockwise from its start angle to its end
                     ' angle. Passing AngleB first draws the arc from the next line's start round
@@ -1105,10 +1105,10 @@ CopyDstncSt:            '壁面後退距離表記用
                 Next
 
                 '図形を閉じる円弧の書込
-                ElseX = stLineM(UBound(stLineM, 1)).enPoint.ptX
+                CenterX = stLineM(UBound(stLineM, 1)).enPoint.ptX
                 ' Closing arc from the last Kinrin line to the first, centred on the end of the
                 ' last stLineM entry, with the same gap checks and angle mapping as the loop.
-                ElseY = stLineM(UBound(stLineM, 1)).enPoint.ptY
+                CenterY = stLineM(UBound(stLineM, 1)).enPoint.ptY
                 OutsideX = Kinrin(UBound(Kinrin, 1)).enPoint.ptX
                 OutsideY = Kinrin(UBound(Kinrin, 1)).enPoint.ptY
                 ElbowX = Kinrin(0).stPoint.ptX
@@ -1125,69 +1125,69 @@ CopyDstncSt:            '壁面後退距離表記用
                     GoTo Zenka1
                 End If
 
-                If Math.Abs(OutsideX - ElseX) < 0.1 Then
+                If Math.Abs(OutsideX - CenterX) < 0.1 Then
 
-                    If OutsideY > ElseY Then
-                        AngleA = Const_Renamed * 0.5
-                    ElseIf OutsideY < ElseY Then
-                        AngleA = Const_Renamed * 0.5 + Const_Renamed
+                    If OutsideY > CenterY Then
+                        AngleA = PI * 0.5
+                    ElseIf OutsideY < CenterY Then
+                        AngleA = PI * 0.5 + PI
                     End If
 
-                ElseIf Math.Abs(OutsideY - ElseY) < 0.1 Then
+                ElseIf Math.Abs(OutsideY - CenterY) < 0.1 Then
 
-                    If OutsideX > ElseX Then
+                    If OutsideX > CenterX Then
                         AngleA = 0
-                    ElseIf OutsideX < ElseX Then
-                        AngleA = Const_Renamed
+                    ElseIf OutsideX < CenterX Then
+                        AngleA = PI
                     End If
 
                 Else
 
-                    AngleA = Math.Abs(Math.Atan((OutsideY - ElseY) / (OutsideX - ElseX)))
+                    AngleA = Math.Abs(Math.Atan((OutsideY - CenterY) / (OutsideX - CenterX)))
 
-                    If OutsideX - ElseX < 0 And OutsideY - ElseY >= 0 Then
-                        AngleA = Const_Renamed - AngleA
-                    ElseIf OutsideX - ElseX >= 0 And OutsideY - ElseY < 0 Then
-                        AngleA = Const_Renamed * 2 - AngleA
-                    ElseIf OutsideX - ElseX < 0 And OutsideY - ElseY < 0 Then
-                        AngleA = AngleA + Const_Renamed
+                    If OutsideX - CenterX < 0 And OutsideY - CenterY >= 0 Then
+                        AngleA = PI - AngleA
+                    ElseIf OutsideX - CenterX >= 0 And OutsideY - CenterY < 0 Then
+                        AngleA = PI * 2 - AngleA
+                    ElseIf OutsideX - CenterX < 0 And OutsideY - CenterY < 0 Then
+                        AngleA = AngleA + PI
                     End If
 
                 End If
 
-                If Math.Abs(ElbowX - ElseX) < 0.1 Then
+                If Math.Abs(ElbowX - CenterX) < 0.1 Then
 
-                    If ElbowY > ElseY Then
-                        AngleB = Const_Renamed * 0.5
-                    ElseIf ElbowY < ElseY Then
-                        AngleB = Const_Renamed * 0.5 + Const_Renamed
+                    If ElbowY > CenterY Then
+                        AngleB = PI * 0.5
+                    ElseIf ElbowY < CenterY Then
+                        AngleB = PI * 0.5 + PI
                     End If
 
-                ElseIf Math.Abs(ElbowY - ElseY) < 0.1 Then
+                ElseIf Math.Abs(ElbowY - CenterY) < 0.1 Then
 
-                    If ElbowX > ElseX Then
+                    If ElbowX > CenterX Then
                         AngleB = 0
-                    ElseIf ElbowX < ElseX Then
-                        AngleB = Const_Renamed
+                    ElseIf ElbowX < CenterX Then
+                        AngleB = PI
                     End If
 
                 Else
 
-                    AngleB = Math.Abs(Math.Atan((ElbowY - ElseY) / (ElbowX - ElseX)))
+                    AngleB = Math.Abs(Math.Atan((ElbowY - CenterY) / (ElbowX - CenterX)))
 
-                    If ElbowX - ElseX < 0 And ElbowY - ElseY >= 0 Then
-                        AngleB = Const_Renamed - AngleB
-                    ElseIf ElbowX - ElseX >= 0 And ElbowY - ElseY < 0 Then
-                        AngleB = Const_Renamed * 2 - AngleB
-                    ElseIf ElbowX - ElseX < 0 And ElbowY - ElseY < 0 Then
-                        AngleB = AngleB + Const_Renamed
+                    If ElbowX - CenterX < 0 And ElbowY - CenterY >= 0 Then
+                        AngleB = PI - AngleB
+                    ElseIf ElbowX - CenterX >= 0 And ElbowY - CenterY < 0 Then
+                        AngleB = PI * 2 - AngleB
+                    ElseIf ElbowX - CenterX < 0 And ElbowY - CenterY < 0 Then
+                        AngleB = AngleB + PI
                     End If
 
                 End If
 
                 'AutoCAD 円弧
-                adDPoints(0) = ElseX
-                adDPoints(1) = ElseY
+                adDPoints(0) = CenterX
+                adDPoints(1) = CenterY
                 adDPoints(2) = 0
 
                 With objAcApp.ActiveDocument.ModelSpace
@@ -1305,26 +1305,26 @@ Zenka1:
                     If dX = 0 And dY = 0 Then
                         dAtanDk = 0
                     ElseIf dX = 0 And dY > 0 Then
-                        dAtanDk = Const_Renamed / 2
+                        dAtanDk = PI / 2
                     ElseIf dX = 0 And dY < 0 Then
-                        dAtanDk = Const_Renamed / 2 * -1
+                        dAtanDk = PI / 2 * -1
                     ElseIf dY = 0 And dX > 0 Then
                         dAtanDk = 0
                     ElseIf dY = 0 And dX < 0 Then
-                        dAtanDk = Const_Renamed
+                        dAtanDk = PI
                     Else
                         dAtanDk = Math.Atan(dY / dX)
 
                         If dY < 0 And dX > 0 Then
                             dAtanDk = Math.Atan(dY / dX)
                         ElseIf dY < 0 And dX < 0 Then
-                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                            dAtanDk = Math.Atan(dY / dX) + PI
                         ElseIf dY > 0 And dX > 0 Then
                             dAtanDk = Math.Atan(dY / dX)
                         ElseIf dY > 0 And dX < 0 Then
-                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                            dAtanDk = Math.Atan(dY / dX) + PI
                         Else
-                            dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                            dAtanDk = Math.Atan(dY / dX) + PI
                         End If
 
                     End If
@@ -1441,26 +1441,26 @@ Zenka1:
                         If dX = 0 And dY = 0 Then
                             dAtanDk = 0
                         ElseIf dX = 0 And dY > 0 Then
-                            dAtanDk = Const_Renamed / 2
+                            dAtanDk = PI / 2
                         ElseIf dX = 0 And dY < 0 Then
-                            dAtanDk = Const_Renamed / 2 * -1
+                            dAtanDk = PI / 2 * -1
                         ElseIf dY = 0 And dX > 0 Then
                             dAtanDk = 0
                         ElseIf dY = 0 And dX < 0 Then
-                            dAtanDk = Const_Renamed
+                            dAtanDk = PI
                         Else
                             dAtanDk = Math.Atan(dY / dX)
 
                             If dY < 0 And dX > 0 Then
                                 dAtanDk = Math.Atan(dY / dX)
                             ElseIf dY < 0 And dX < 0 Then
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             ElseIf dY > 0 And dX > 0 Then
                                 dAtanDk = Math.Atan(dY / dX)
                             ElseIf dY > 0 And dX < 0 Then
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             Else
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             End If
 
                         End If
@@ -1615,26 +1615,26 @@ SiteP:
                         If dX = 0 And dY = 0 Then
                             dAtanDk = 0
                         ElseIf dX = 0 And dY > 0 Then
-                            dAtanDk = Const_Renamed / 2
+                            dAtanDk = PI / 2
                         ElseIf dX = 0 And dY < 0 Then
-                            dAtanDk = Const_Renamed / 2 * -1
+                            dAtanDk = PI / 2 * -1
                         ElseIf dY = 0 And dX > 0 Then
                             dAtanDk = 0
                         ElseIf dY = 0 And dX < 0 Then
-                            dAtanDk = Const_Renamed
+                            dAtanDk = PI
                         Else
                             dAtanDk = Math.Atan(dY / dX)
 
                             If dY < 0 And dX > 0 Then
                                 dAtanDk = Math.Atan(dY / dX)
                             ElseIf dY < 0 And dX < 0 Then
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             ElseIf dY > 0 And dX > 0 Then
                                 dAtanDk = Math.Atan(dY / dX)
                             ElseIf dY > 0 And dX < 0 Then
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             Else
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             End If
 
                         End If
@@ -1733,26 +1733,26 @@ SitPDN:
                         If dX = 0 And dY = 0 Then
                             dAtanDk = 0
                         ElseIf dX = 0 And dY > 0 Then
-                            dAtanDk = Const_Renamed / 2
+                            dAtanDk = PI / 2
                         ElseIf dX = 0 And dY < 0 Then
-                            dAtanDk = Const_Renamed / 2 * -1
+                            dAtanDk = PI / 2 * -1
                         ElseIf dY = 0 And dX > 0 Then
                             dAtanDk = 0
                         ElseIf dY = 0 And dX < 0 Then
-                            dAtanDk = Const_Renamed
+                            dAtanDk = PI
                         Else
                             dAtanDk = Math.Atan(dY / dX)
 
                             If dY < 0 And dX > 0 Then
                                 dAtanDk = Math.Atan(dY / dX)
                             ElseIf dY < 0 And dX < 0 Then
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             ElseIf dY > 0 And dX > 0 Then
                                 dAtanDk = Math.Atan(dY / dX)
                             ElseIf dY > 0 And dX < 0 Then
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             Else
-                                dAtanDk = Math.Atan(dY / dX) + Const_Renamed
+                                dAtanDk = Math.Atan(dY / dX) + PI
                             End If
 
                         End If

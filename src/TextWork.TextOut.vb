@@ -10,14 +10,14 @@ Partial Public Class TextWork
     ''' </summary>
     Public Sub TextOut(ByVal InptFlg As Integer)
         Dim i As Integer, j As Integer, k As Integer, s As Integer
-        Dim Call1 As Integer
+        Dim Radius As Integer
 
         Dim dx1 As Double, dy1 As Double, dx2 As Double, dy2 As Double, ax1 As Double, ay1 As Double
         Dim ax2 As Double, ay2 As Double, ax3 As Double, ay3 As Double, ax4 As Double, ay4 As Double
         Dim px0 As Double, py0 As Double, px1 As Double, py1 As Double, px2 As Double, py2 As Double
         Dim px3 As Double, py3 As Double, px4 As Double, py4 As Double, px5 As Double, py5 As Double
         Dim px6 As Double, py6 As Double, px7 As Double, py7 As Double
-        Dim px10 As Double
+        Dim arcCnt As Double
         Dim dx3 As Double, dy3 As Double, dx4 As Double, dy4 As Double, ax10 As Double, ay10 As Double
         Dim bx1 As Double, by1 As Double, bx2 As Double, by2 As Double
         Dim kx0() As Double, ky0() As Double
@@ -27,7 +27,7 @@ Partial Public Class TextWork
         Dim Kakudo1 As Double, Kakudo2 As Double
         Dim LyrNum As Integer
         Dim Flg As Integer, JudgeHit As Integer, JudgeHit2 As Integer, KouzouUmu As Integer
-        Dim bnb As Double
+        Dim divNum As Double
 
         Dim PIE As Double
 
@@ -45,16 +45,16 @@ Partial Public Class TextWork
 
         s = UBound(sArrayJ)
 
-        ' px10 is borrowed as an index here. The loop never exits early, so the last entry
-        ' starting with "cn" is the one replaced. If none matches, px10 stays 0 and the first
+        ' arcCnt is borrowed as an index here. The loop never exits early, so the last entry
+        ' starting with "cn" is the one replaced. If none matches, arcCnt stays 0 and the first
         ' entry is overwritten.
-        px10 = 0
+        arcCnt = 0
         For i = 0 To s
             If Left(sArrayJ(i), 2) = "cn" Then
-                px10 = i
+                arcCnt = i
             End If
         Next
-        sArrayJ(px10) = "cn" & iCngTxtType '変換レイヤグループの色タイプ設定
+        sArrayJ(arcCnt) = "cn" & iCngTxtType '変換レイヤグループの色タイプ設定
 
         j = 0
         s = UBound(sArrayJ)
@@ -846,10 +846,10 @@ Partial Public Class TextWork
             PIE = Math.Atan(1) * 4
 
             '５ｍ火災見立て線
-            Call1 = 5000
-            px10 = 0
+            Radius = 5000
+            arcCnt = 0
 
-            ' Draws an arc of radius Call1 at each corner of the boundary. The centre is the
+            ' Draws an arc of radius Radius at each corner of the boundary. The centre is the
             ' end of boundary segment i. The arc runs from the direction of the start of 5 m
             ' line i+1 to the direction of the end of 5 m line i. stLineM and stLine5 must be
             ' index-aligned. The loop stops one short, and the closing corner from the last
@@ -926,9 +926,9 @@ Partial Public Class TextWork
                     ' The start angle is Kakudo2 (start of the next line) and the end angle is
                     ' Kakudo1 (end of this line). The floor arcs further down pass the two
                     ' angles the other way round.
-                    sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Call1 & " " & Kakudo2 & " " & Kakudo1
+                    sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Radius & " " & Kakudo2 & " " & Kakudo1
                     ReDim Preserve sArrayJ(s + 1)
-                    px10 += 1
+                    arcCnt += 1
                 End If
             Next
 
@@ -991,23 +991,23 @@ Partial Public Class TextWork
                 Kakudo2 = MyCal.RadToDeg(Kakudo2)
                 Kakudo1 = MyCal.RadToDeg(Kakudo1)
                 s = UBound(sArrayJ)
-                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Call1 & " " & Kakudo2 & " " & Kakudo1
+                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Radius & " " & Kakudo2 & " " & Kakudo1
                 ReDim Preserve sArrayJ(s + 1)
-                px10 += 1
+                arcCnt += 1
             End If
 
-            ' px10 counts the arcs written in this pass. Zero means no corner produced an arc.
+            ' arcCnt counts the arcs written in this pass. Zero means no corner produced an arc.
             ' Only a notice is shown and the output is still written.
-            If px10 = 0 Then
+            If arcCnt = 0 Then
                 MessageBox.Show("測定線が正しく描画できていない可能性があります。" & vbCrLf & "開始位置を変えることで改善する場合があります。", "注意")
             End If
 
             '１０ｍ火災見立て線
 
-            px10 = 0
+            arcCnt = 0
             ' Second pass of the same arcs for the 10 m lines, with radius 10000. The counter
             ' is reset so its notice reflects this pass alone.
-            Call1 = 10000
+            Radius = 10000
 
             For i = 0 To UBound(stLine10) - 1
                 dx1 = stLineM(i).enPoint.ptX
@@ -1067,9 +1067,9 @@ Partial Public Class TextWork
                     Kakudo2 = MyCal.RadToDeg(Kakudo2)
                     Kakudo1 = MyCal.RadToDeg(Kakudo1)
                     s = UBound(sArrayJ)
-                    sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Call1 & " " & Kakudo2 & " " & Kakudo1
+                    sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Radius & " " & Kakudo2 & " " & Kakudo1
                     ReDim Preserve sArrayJ(s + 1)
-                    px10 += 1
+                    arcCnt += 1
                 End If
             Next
 
@@ -1130,12 +1130,12 @@ Partial Public Class TextWork
                 Kakudo2 = MyCal.RadToDeg(Kakudo2)
                 Kakudo1 = MyCal.RadToDeg(Kakudo1)
                 s = UBound(sArrayJ)
-                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Call1 & " " & Kakudo2 & " " & Kakudo1
+                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Radius & " " & Kakudo2 & " " & Kakudo1
                 ReDim Preserve sArrayJ(s + 1)
-                px10 += 1
+                arcCnt += 1
             End If
 
-            If px10 = 0 Then
+            If arcCnt = 0 Then
                 MessageBox.Show("測定線が正しく描画できていない可能性があります。" & vbCrLf & "開始位置を変えることで改善する場合があります。", "注意")
             End If
 
@@ -1762,9 +1762,9 @@ Partial Public Class TextWork
             If stLineE3 Is Nothing = False Then
                 If UBound(stLineE3) >= 1 Then
                     ' Radius of the corner arcs for the 3 m lines.
-                    Call1 = 3000
+                    Radius = 3000
 
-                    px10 = 0
+                    arcCnt = 0
                     For i = 0 To UBound(stLineE3)
                         ' An arc at corner i is drawn unless both the EndPnt flag of edge i
                         ' and the StrPnt flag of edge i+1 are False. The last edge pairs with
@@ -1820,7 +1820,7 @@ Partial Public Class TextWork
                                 by1 = stLineE3(i + 2).stPoint.ptY
                             End If
 
-                            ' Continue For here also skips the px10 count.
+                            ' Continue For here also skips the arcCnt count.
                             If (Math.Abs(ax1 - ax2) < 0.1 And Math.Abs(ay1 - ay2) < 0.1) Or (ax1 = 0 And ay1 = 0) Or (ax2 = 0 And ay2 = 0) Then
                                 Continue For
                             ElseIf Math.Abs(ax1 - dx1) < 0.1 Then
@@ -1905,20 +1905,20 @@ Partial Public Class TextWork
                                 s = UBound(sArrayJ)
                                 ' Angles are passed as Kakudo1 then Kakudo2, the reverse of
                                 ' the plan-view arcs.
-                                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Call1 & " " & Kakudo1 & " " & Kakudo2
+                                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Radius & " " & Kakudo1 & " " & Kakudo2
                                 ReDim Preserve sArrayJ(s + 1)
-                                px10 += 1
+                                arcCnt += 1
                             End If
                         End If
                     Next
 
                 End If
             End If
-            px10 = 0
+            arcCnt = 0
             If stLineE5 Is Nothing = False Then
                 If UBound(stLineE5) >= 1 Then
                     ' Radius of the corner arcs for the stLineE5 lines.
-                    Call1 = 5000
+                    Radius = 5000
 
                     ' Same corner arcs as the 3 m pass, using stLineE5, stEdgBrdr5 and radius
                     ' 5000. stLineE must again share the upper bound.
@@ -2043,9 +2043,9 @@ Partial Public Class TextWork
 
                             Else
                                 s = UBound(sArrayJ)
-                                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Call1 & " " & Kakudo1 & " " & Kakudo2
+                                sArrayJ(s) = "ci " & dx1 & " " & dy1 & " " & Radius & " " & Kakudo1 & " " & Kakudo2
                                 ReDim Preserve sArrayJ(s + 1)
-                                px10 += 1
+                                arcCnt += 1
                             End If
                         End If
                     Next
@@ -2094,14 +2094,14 @@ Partial Public Class TextWork
                         ' sits at the midpoint. For example, (0,0)-(9000,0) puts it at x 3000
                         ' instead of 4500.
                         If bRikauDstncWrite = True Then
-                            bnb = 3
+                            divNum = 3
                         Else
-                            bnb = 2
+                            divNum = 2
                         End If
                         px0 = px2 - px1
                         py0 = py2 - py1
-                        dx1 = px1 + (px2 - px1) / bnb
-                        dy1 = py1 + (py2 - py1) / bnb
+                        dx1 = px1 + (px2 - px1) / divNum
+                        dy1 = py1 + (py2 - py1) / divNum
 
                         ax1 = MyCal.AxisToUnitC(px1, py1, px2, py2).amtX
                         ay1 = MyCal.AxisToUnitC(px1, py1, px2, py2).amtY
@@ -2395,14 +2395,14 @@ Partial Public Class TextWork
                         ElseIf Math.Sqrt((px2 - px1) ^ 2 + (py2 - py1) ^ 2) < 4000 Then
                         Else
                             If bRikauDstncWrite = True Then
-                                bnb = 3
+                                divNum = 3
                             Else
-                                bnb = 2
+                                divNum = 2
                             End If
                             px0 = px2 - px1
                             py0 = py2 - py1
-                            dx1 = px1 + (px2 - px1) / bnb
-                            dy1 = py1 + (py2 - py1) / bnb
+                            dx1 = px1 + (px2 - px1) / divNum
+                            dy1 = py1 + (py2 - py1) / divNum
 
                             ax1 = MyCal.AxisToUnitC(px1, py1, px2, py2).amtX
                             ay1 = MyCal.AxisToUnitC(px1, py1, px2, py2).amtY

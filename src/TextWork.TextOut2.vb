@@ -14,7 +14,7 @@ Partial Public Class TextWork
     Public Sub TextOut2()
 
         Dim i As Integer, j As Integer, k As Integer
-        Dim xyaaa As Integer
+        Dim LoopCnt As Integer
         Dim tmpDbl As Double
         Dim zp As Integer
 
@@ -34,7 +34,7 @@ Partial Public Class TextWork
 
         Dim my_x0 As Double, my_x1 As Double, my_y0 As Double, my_y1 As Double
         Dim x_Average As Double, y_Average As Double
-        Dim tXYZ As Double
+        Dim LoopOFF As Double
         Dim fixWH As Double
         Dim dPnt0 As Double
         Dim dPnt1 As Double
@@ -73,15 +73,15 @@ Partial Public Class TextWork
         ' The array is cut back to the first "#" line, which is kept as the free slot the "lg"
         ' record overwrites. Without any "#", only element 0 survives and is then replaced by
         ' "lg".
-        xyaaa = 0
+        LoopCnt = 0
         i = UBound(sArrayJ)
         For j = 0 To i
             If Left$(sArrayJ(j), 1) = "#" Then
-                xyaaa = j
+                LoopCnt = j
                 Exit For
             End If
         Next
-        ReDim Preserve sArrayJ(xyaaa)
+        ReDim Preserve sArrayJ(LoopCnt)
         ' Letters a–f in either case map to groups 10–15. Anything else goes through Val, which
         ' yields 0 for non-numeric text, so unknown input selects group 0.
         If sCngLayerG = "a" Or sCngLayerG = "A" Then
@@ -365,8 +365,8 @@ Partial Public Class TextWork
                 Next
 
             Else
-                tXYZ = 0
-                xyaaa = 0
+                LoopOFF = 0
+                LoopCnt = 0
 
                 ' SetBckDst is overwritten here and left at the last distance tried after the
                 ' loop.
@@ -377,7 +377,7 @@ Partial Public Class TextWork
                 ' compared with the previous pass, or 1000 passes run. The pass that stops the
                 ' loop draws nothing. With StbckRptDst of 0 the area never changes, so only the
                 ' 1000-pass cap ends the loop.
-                Do While tXYZ = 0 And xyaaa < 1000
+                Do While LoopOFF = 0 And LoopCnt < 1000
                     SetBckDst = SetBckDst + StbckRptDst
                     ' SqareSum, OffSqr and lnLstSum are read after this call on each pass, so they
                     ' must reflect the new SetBckDst.
@@ -389,17 +389,17 @@ Partial Public Class TextWork
 
                     ' Keeps every pass's total so the next pass can compare with the previous one.
                     ' 1001 slots cover the 1000-pass cap.
-                    SetBckArray(xyaaa) = tmpDbl
+                    SetBckArray(LoopCnt) = tmpDbl
                     If OffSqr = 0 Then
                         MessageBox.Show("有効な領域を算出できません。", "エラー",
                             MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                        tXYZ = 1
+                        LoopOFF = 1
                     Else
                         If AreaSum < tmpDbl Then
-                            tXYZ = 1
+                            LoopOFF = 1
 
-                        ElseIf xyaaa > 0 AndAlso SetBckArray(xyaaa - 1) < tmpDbl Then
-                            tXYZ = 1
+                        ElseIf LoopCnt > 0 AndAlso SetBckArray(LoopCnt - 1) < tmpDbl Then
+                            LoopOFF = 1
                         Else
                             For j = 0 To lnLstSum.GetLength(0) - 1
                                 For k = 0 To lnLstSum.GetLength(1) - 1
@@ -475,7 +475,7 @@ Partial Public Class TextWork
 
                         End If
                     End If
-                    xyaaa = xyaaa + 1
+                    LoopCnt = LoopCnt + 1
                 Loop
 
 
