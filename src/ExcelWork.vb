@@ -129,7 +129,7 @@ Public Class ExcelWork
                             .Cells(4 + iCntZ, 3) = iLine(iCntZ).stPoint.ptY
                             .Cells(4 + iCntZ, 4) = iLine(iCntZ).enPoint.ptX
                             .Cells(4 + iCntZ, 5) = iLine(iCntZ).enPoint.ptY
-                            If iBorder(iCntZ) = 3 Then
+                            If iBorder(iCntZ) = BorderType.TAPER Then
                                 .Cells(4 + iCntZ, 6) = "〇"
                             End If
                         Next
@@ -238,7 +238,7 @@ Public Class ExcelWork
                         .Cells(4 + iCntZ, 3) = iLine(iCntZ).stPoint.ptY
                         .Cells(4 + iCntZ, 4) = iLine(iCntZ).enPoint.ptX
                         .Cells(4 + iCntZ, 5) = iLine(iCntZ).enPoint.ptY
-                        If iBorder(iCntZ) = 3 Then
+                        If iBorder(iCntZ) = BorderType.TAPER Then
                             .Cells(4 + iCntZ, 6) = "〇"
                         End If
                     Next
@@ -393,7 +393,7 @@ Public Class ExcelWork
                     .Cells(4 + iCntZ, 3) = iLine(iCntZ).stPoint.ptY
                     .Cells(4 + iCntZ, 4) = iLine(iCntZ).enPoint.ptX
                     .Cells(4 + iCntZ, 5) = iLine(iCntZ).enPoint.ptY
-                    If iBorder(iCntZ) = 3 Then
+                    If iBorder(iCntZ) = BorderType.TAPER Then
                         .Cells(4 + iCntZ, 6) = "〇"
                     End If
                 Next
@@ -498,9 +498,9 @@ Public Class ExcelWork
                                 ' The marker must match the "〇" written on export exactly; any
                                 ' other text, including blank, reads back as 1.
                                 If .Cells(4 + p, 6).Text = "〇" Then
-                                    iBorder(p) = 3
+                                    iBorder(p) = BorderType.TAPER
                                 Else
-                                    iBorder(p) = 1
+                                    iBorder(p) = BorderType.PROPER
                                 End If
 
                                 nRow = nRow + 1
@@ -532,7 +532,7 @@ Public Class ExcelWork
                                 ' so it overrides the 1 or 3 taken from the corner-cut column.
                                 If .Cells(4 + p, 7).Text <> 0 And .Cells(4 + p, 7).Text <> "" Then
                                     iBorderNum = .Cells(4 + p, 11).value
-                                    iBorder(iBorderNum) = 2
+                                    iBorder(iBorderNum) = BorderType.ROAD
 
                                 End If
                             End If

@@ -78,8 +78,8 @@ Partial Public Class ModelWork
             If iBorderC(i) = 2 Or iBorderC(i) = 5 Then    '道-道70　又は道-橋
                 For j = 0 To n
                     If iBrdNum(i) = stRoadType(j).iBrdNum Then    '道路線と道路中心線が一致しているか
-                        If Not (stRoadType(j).EdgTypeSt = 4 And _
-                            stRoadType(j).EdgTypeEn = 4) Then    '状態4の歩道範囲は無し
+                        If Not (stRoadType(j).EdgTypeSt = RoadEdgeType.FUKURO And _
+                            stRoadType(j).EdgTypeEn = RoadEdgeType.FUKURO) Then    '状態4の歩道範囲は無し
                             If ShunNumsw(i) = True Then
                                 ' ReDim without Preserve clears the road's earlier segments. The 5
                                 ' m and 10 m arrays get the same size, so the offset loops can use
@@ -264,7 +264,7 @@ Partial Public Class ModelWork
             x6 = x4 + VectortoUnit(AxistoVector(x3, y3, x4, y4)).X * 100000
             y6 = y4 + VectortoUnit(AxistoVector(x3, y3, x4, y4)).Y * 100000
             '始点回転
-            If stRoadType(i).EdgTypeSt = 1 Then
+            If stRoadType(i).EdgTypeSt = RoadEdgeType.OPEN Then
                 vcc = MyCal.DegToRad(dr)
                 For j = 0 To JyoNum
                     stRotateL(j).stPoint.ptX = x1
@@ -389,7 +389,7 @@ Partial Public Class ModelWork
                 Next j
             End If
             '終点回転
-            If stRoadType(i).EdgTypeEn = 1 Then
+            If stRoadType(i).EdgTypeEn = RoadEdgeType.OPEN Then
                 vcc = MyCal.DegToRad(dr)
                 For j = 0 To JyoNum
                     stRotateR(j).stPoint.ptX = x2

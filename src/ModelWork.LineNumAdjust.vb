@@ -25,7 +25,7 @@ Partial Public Class ModelWork
         ' Drops every entry whose dLoadWide is 3 and shifts the rest down in order, so iLine2 and
         ' dLoadWide stay index-aligned.
         For i = 0 To L2
-            If dLoadWide(i) = 3 Then
+            If dLoadWide(i) = BorderType.TAPER Then
                 NumCnt += 1
             Else
                 iLine2(i - NumCnt) = iLine2(i)
@@ -35,7 +35,7 @@ Partial Public Class ModelWork
         NumCnt = 0
         ' Same compaction applied to dLoadWide itself, keeping every value except 3.
         For i = 0 To L2
-            If dLoadWide(i) <> 3 Then
+            If dLoadWide(i) <> BorderType.TAPER Then
                 dLoadWide(i - NumCnt) = dLoadWide(i)
             Else
                 NumCnt += 1

@@ -34,7 +34,7 @@ Partial Public Class ModelWork
         WorkNum = 0
         For i = 0 To NormalNum
             '法面始点　ヘアレットの境界線　両側始点　及び　法面交点　をJJCLから読み取り
-            If Hairetsu.iBorderCP(i) = 1 Then
+            If Hairetsu.iBorderCP(i) = BorderType.PROPER Then
                 Hairetsu.stNewCLine(i) = Hairetsu.iNewLine(i)
                 GoTo Subexit
             End If
@@ -258,7 +258,7 @@ Subexit:
         ' Drops lines whose border type is 3. WorkNum is reused as the loop variable because its
         ' split count is no longer needed after the ReDim above.
         For WorkNum = 0 To NormalNum
-            If Hairetsu.iBorderC(WorkNum) <> 3 Then
+            If Hairetsu.iBorderC(WorkNum) <> BorderType.TAPER Then
                 Hairetsu.stNewC3Line(k) = Hairetsu.stNewC2Line(WorkNum)
                 k += 1
                 j += 1

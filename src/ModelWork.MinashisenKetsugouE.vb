@@ -38,7 +38,7 @@ Partial Public Class ModelWork
             For i = 0 To ii
                 ' Width 3 entries are dropped from iLine2 and dLoadWide, and stLineC is cut to the
                 ' same length.
-                If dLoadWide(i) = 3 Then
+                If dLoadWide(i) = BorderType.TAPER Then
                     itemp = itemp + 1
                 Else
                     ' The write index i - itemp never passes i, so compacting in place never
@@ -50,7 +50,7 @@ Partial Public Class ModelWork
 
             itemp = 0
             For i = 0 To ii
-                If dLoadWide(i) <> 3 Then
+                If dLoadWide(i) <> BorderType.TAPER Then
                     dLoadWide(i - itemp) = dLoadWide(i)
                 Else
                     itemp = itemp + 1

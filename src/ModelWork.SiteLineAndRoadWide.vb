@@ -188,7 +188,7 @@ Partial Public Class ModelWork
 
         kmKosuu = 0
         For cntTyoku = 0 To gyou
-            If iBorder(cntTyoku) = 3 Then
+            If iBorder(cntTyoku) = BorderType.TAPER Then
                 stSumikir(kmKosuu).stPoint.ptX = iLine(cntTyoku).stPoint.ptX
                 stSumikir(kmKosuu).stPoint.ptY = iLine(cntTyoku).stPoint.ptY
                 stSumikir(kmKosuu).enPoint.ptX = iLine(cntTyoku).enPoint.ptX
@@ -236,11 +236,11 @@ Partial Public Class ModelWork
                 TmPntY = Sqrt((RdStX - HnStX) ^ 2 + (RdStY - HnStY) ^ 2)
                 TmPntX = Sqrt((RdEnX - HnEnX) ^ 2 + (RdEnY - HnEnY) ^ 2)
 
-                ' Kinds: 1 free end, 2 near the boundary line or near another road, 3 shares an
-                ' end with another centre line within 1, 4 lies on another centre line or on any
-                ' line of iLine. Later checks override earlier ones.
-                stRoadType(cntTyoku).EdgTypeSt = 1
-                stRoadType(cntTyoku).EdgTypeEn = 1
+                ' Kinds: OPEN free end, CLOSE near the boundary line or near another road, CONECT
+                ' shares an end with another centre line within 1, FUKURO lies on another centre
+                ' line or on any line of iLine. Later checks override earlier ones.
+                stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.OPEN
+                stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.OPEN
 
                 stFlg = 0
                 enFlg = 0
@@ -250,7 +250,7 @@ Partial Public Class ModelWork
                 If UBound(stRoadType) = 0 Then '1本の場合
                     '始点判定
                     If MyCal.JdgLineSegPoint(HnStX, HnStY, RdStX, RdStY, RdEnX, RdEnY) Or TmPntY < 300.0# Then
-                        stRoadType(cntTyoku).EdgTypeSt = 2
+                        stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.CLOSE
                     End If
                     For cntHeikou = 0 To gyou
                         RdEdgX = iLine(cntHeikou).stPoint.ptX
@@ -265,7 +265,7 @@ Partial Public Class ModelWork
 
                     '終点判定
                     If MyCal.JdgLineSegPoint(HnEnX, HnEnY, RdStX, RdStY, RdEnX, RdEnY) Or TmPntX < 300.0# Then
-                        stRoadType(cntTyoku).EdgTypeEn = 2
+                        stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.CLOSE
                     End If
                     For cntHeikou = 0 To gyou
                         RdEdgX = iLine(cntHeikou).stPoint.ptX
@@ -290,19 +290,19 @@ Partial Public Class ModelWork
                             YokoY = stRoadType(cnt1).EnPoint.ptY
 
                             If (Abs(StX - TateX) < 1.0# And Abs(StY - TateY) < 1.0#) Or (Abs(StX - YokoX) < 1.0# And Abs(StY - YokoY) < 1.0#) Then
-                                stRoadType(cntTyoku).EdgTypeSt = 3 '中心線が交差している場合
+                                stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.CONECT '中心線が交差している場合
 
                             ElseIf MyCal.JdgLineIntSec(StX, StY, EnX, EnY, TateX, TateY, YokoX, YokoY) = False And MyCal.JdgLineIntSec(StXS, StYS, EnX, EnY, TateX, TateY, YokoX, YokoY) Then
-                                stRoadType(cntTyoku).EdgTypeSt = 2
+                                stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.CLOSE
 
                             ElseIf MyCal.JdgLineSegPoint(HnStX, HnStY, RdStX, RdStY, RdEnX, RdEnY) Or TmPntY < 300.0# Then
-                                stRoadType(cntTyoku).EdgTypeSt = 2
+                                stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.CLOSE
 
                             ElseIf MyCal.JdgLineIntSec(StX, StY, EnX, EnY, TateX, TateY, YokoX, YokoY) = False And Abs(MyCal.LineSegDst(YokoX, YokoY, EnX, EnY, StXS, StYS)) < 500.0# Then
                                 XDst = MyCal.NormalPntToSegLineC(YokoX, YokoY, EnX, EnY, StXS, StYS).ptX
                                 YDst = MyCal.NormalPntToSegLineC(YokoX, YokoY, EnX, EnY, StXS, StYS).ptY
                                 If MyCal.JdgLineSegPoint(XDst, YDst, (StX + EnX) / 2.0#, (StY + EnY) / 2.0#, StXS, StYS) Then
-                                    stRoadType(cntTyoku).EdgTypeSt = 2
+                                    stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.CLOSE
                                 End If
 
                             End If
@@ -329,19 +329,19 @@ Partial Public Class ModelWork
 
                             If (Abs(EnX - TateX) < 1.0# And Abs(EnY - TateY) < 1.0#) _
                             Or (Abs(EnX - YokoX) < 1.0# And Abs(EnY - YokoY) < 1.0#) Then
-                                stRoadType(cntTyoku).EdgTypeEn = 3  '中心線が交差している場合
+                                stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.CONECT  '中心線が交差している場合
 
                             ElseIf MyCal.JdgLineIntSec(StX, StY, EnX, EnY, TateX, TateY, YokoX, YokoY) = False And MyCal.JdgLineIntSec(EnXS, EnYS, StX, StY, TateX, TateY, YokoX, YokoY) Then
-                                stRoadType(cntTyoku).EdgTypeEn = 2
+                                stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.CLOSE
 
                             ElseIf MyCal.JdgLineSegPoint(HnEnX, HnEnY, RdStX, RdStY, RdEnX, RdEnY) Or TmPntX < 300.0# Then
-                                stRoadType(cntTyoku).EdgTypeEn = 2
+                                stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.CLOSE
 
                             ElseIf MyCal.JdgLineIntSec(StX, StY, EnX, EnY, TateX, TateY, YokoX, YokoY) = False And Abs(MyCal.LineSegDst(TateX, TateY, StX, StY, EnXS, EnYS)) < 500.0# Then
                                 XDst = MyCal.NormalPntToSegLineC(TateX, TateY, StX, StY, EnXS, EnYS).ptX
                                 YDst = MyCal.NormalPntToSegLineC(TateX, TateY, StX, StY, EnXS, EnYS).ptY
                                 If MyCal.JdgLineSegPoint(XDst, YDst, (StX + EnX) / 2.0#, (StY + EnY) / 2.0#, EnXS, EnYS) Then
-                                    stRoadType(cntTyoku).EdgTypeEn = 2
+                                    stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.CLOSE
                                 End If
 
                             End If
@@ -390,16 +390,16 @@ Partial Public Class ModelWork
                 Next cntX
 
                 If cnt1 = 1 Or cnt2 = 1 Then
-                    stRoadType(cntTyoku).EdgTypeSt = 4
-                    stRoadType(cntTyoku).EdgTypeEn = 4
+                    stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.FUKURO
+                    stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.FUKURO
                 End If
 
                 'iLineの場合の端点判定
                 If stFlg = 1 Then
-                    stRoadType(cntTyoku).EdgTypeSt = 4
+                    stRoadType(cntTyoku).EdgTypeSt = RoadEdgeType.FUKURO
                 End If
                 If enFlg = 1 Then
-                    stRoadType(cntTyoku).EdgTypeEn = 4
+                    stRoadType(cntTyoku).EdgTypeEn = RoadEdgeType.FUKURO
                 End If
 
             Next cntTyoku
@@ -412,13 +412,13 @@ Partial Public Class ModelWork
         ' once per referencing road: first as kind 2, each further copy as kind 5. Unreferenced
         ' lines are dropped.
         For cntTyoku = 0 To gyou
-            If iBorder(cntTyoku) = 1 Then
+            If iBorder(cntTyoku) = BorderType.PROPER Then
                 iNewLine(cntHeikou) = iLine(cntTyoku)
-                iBorderCP(cntHeikou) = 1
+                iBorderCP(cntHeikou) = BorderType.PROPER
                 cntHeikou = cntHeikou + 1
-            ElseIf iBorder(cntTyoku) = 3 Then
+            ElseIf iBorder(cntTyoku) = BorderType.TAPER Then
                 iNewLine(cntHeikou) = iLine(cntTyoku)
-                iBorderCP(cntHeikou) = 3
+                iBorderCP(cntHeikou) = BorderType.TAPER
                 cntHeikou = cntHeikou + 1
 
             Else
@@ -516,7 +516,7 @@ Partial Public Class ModelWork
                         stRoadType(cntX).iBrdNum = cntHeikou
                         If kmKosuu = 0 Then
                             iNewLine(cntHeikou) = iLine(cntTyoku)
-                            iBorderCP(cntHeikou) = 2
+                            iBorderCP(cntHeikou) = BorderType.ROAD
                         Else
                             iNewLine(cntHeikou) = iLine(cntTyoku)
                             iBorderCP(cntHeikou) = 5

@@ -364,7 +364,7 @@ Partial Public Class ModelWork
             ' Entries with code 3 are dropped by shifting later ones down in place. The ReDim
             ' Preserve after the loop cuts off the leftover tail.
             For i = 0 To UBound(dLoadWide)
-                If dLoadWide(i) = 3 Then
+                If dLoadWide(i) = BorderType.TAPER Then
                     kSkip = kSkip + 1
                 Else
                     iLine2(i - kSkip) = iLine2(i)
@@ -376,7 +376,7 @@ Partial Public Class ModelWork
             ' The same compaction is applied to dLoadWide, so its indexes stay aligned with
             ' iLine2.
             For i = 0 To UBound(dLoadWide)
-                If dLoadWide(i) <> 3 Then
+                If dLoadWide(i) <> BorderType.TAPER Then
                     dLoadWide(i - kSkip) = dLoadWide(i)
                 Else
                     kSkip = kSkip + 1

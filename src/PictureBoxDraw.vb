@@ -498,11 +498,11 @@ Public Class PictureBoxDraw
                         End If
 
                         '点線、実線、隅切の色表現
-                        If Strflg(j) = 1 Then
+                        If Strflg(j) = BorderType.PROPER Then
                             Pointn = "No." & j + 1 & ":隣地境界線"
-                        ElseIf Strflg(j) = 2 Then
+                        ElseIf Strflg(j) = BorderType.ROAD Then
                             Pointn = "No." & j + 1 & ":道路境界線"
-                        ElseIf Strflg(j) = 3 Then
+                        ElseIf Strflg(j) = BorderType.TAPER Then
                             Pointn = "No." & j + 1 & ":隅切"
                         Else
                             Pointn = "No." & j + 1

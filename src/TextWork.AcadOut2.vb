@@ -1571,7 +1571,7 @@ SiteP:
                         ' shift is half the estimated width: five full-width prefix characters,
                         ' plus the formatted length and the space at half width. For dLL 12345.6
                         ' ("12,346") that is (5 × 325 + 7 × 325 / 2) / 2 = 1381.25.
-                        If dLoadWide(cnt1) = 1 Then
+                        If dLoadWide(cnt1) = BorderType.PROPER Then
                             strText = "隣地境界線 " & Format(dLL, "#,##0")
                             dDistance = ((5 * siTxtTypeW + (Len(Format(dLL, "#,##0").ToString) + 1) * siTxtTypeW / 2) / iScale) / 2
                         Else

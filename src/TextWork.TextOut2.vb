@@ -1150,7 +1150,7 @@ Partial Public Class TextWork
                             ' dLoadWide is read in parallel with iLine. A value of 1 gives a
                             ' neighbour boundary label, and any other value gives a road boundary
                             ' label.
-                            If dLoadWide(j) = 1 Then
+                            If dLoadWide(j) = BorderType.PROPER Then
                                 strDstcName = "隣地境界線 " & Format(dmySngl, "#,##0")
                                 ' Half the estimated label width. 5 wide characters count at full
                                 ' width, and the digits plus the space at half width. For
