@@ -478,7 +478,7 @@ Public Class ExcelWork
             For Each sheet As Global.Microsoft.Office.Interop.Excel.Worksheet In oBook.Worksheets
                 If sheet.Name = "敷地境界（詳細）" Then
                     iSheetKey = 2
-                    oSheet = DirectCast(oSheets.Item("敷地境界（詳細）"), Global.Microsoft.Office.Interop.Excel.Worksheet)
+                    oSheet = oSheets.Item("敷地境界（詳細）")
                     oRng = oSheet.Cells
                     'Cellsコレクション
                     With oRng

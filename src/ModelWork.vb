@@ -94,8 +94,6 @@ Partial Public Class ModelWork
                 myAng = 2 * pai - myAng
             ElseIf ((vec.X < 0) And (vec.Y < 0)) Then
                 myAng += pai '下向きY軸が逆のため
-            Else
-                myAng = myAng
             End If
         End If
         SegAngfrmOrgn = myAng

@@ -347,7 +347,7 @@ Partial Public Class TextWork
                             ReDim Preserve sArrayJ(s + 1)
                             ' Gives "10000", which has 5 characters, so the anchor shift is
                             ' 1.25 × siTxtTypeW / iScale.
-                            sMoji = "10" & "000"
+                            sMoji = "10000"
                             px0 = dx4 - dx3
                             py0 = dy4 - dy3
                             px7 = (dx3 + dx4) / 2

@@ -429,7 +429,7 @@ Partial Public Class TextWork
 
                                                     ' Metres with up to three decimals. For example,
                                                     ' 1500 gives "1.5m" and 2250 gives "2.25m".
-                                                    strDstcName = (Format(SetBckDst / 1000, "0.###") & "m")
+                                                    strDstcName = Format(SetBckDst / 1000, "0.###") & "m"
 
                                                     If sPnt_x0 <= 0 And sPnt_y0 < 0 Then
                                                         sPnt_x0 = sPnt_x0 * -1
@@ -539,7 +539,7 @@ Partial Public Class TextWork
                         SiteXB = MyCal.AxisToUnitC(sThis_x0, sThis_y0, sThis_x1, sThis_y1).amtX
                         SiteYB = MyCal.AxisToUnitC(sThis_x0, sThis_y0, sThis_x1, sThis_y1).amtY
 
-                        strDstcName = ("近隣範囲")
+                        strDstcName = "近隣範囲"
 
                         If sPnt_x0 <= 0 And sPnt_y0 < 0 Then
                             sPnt_x0 = sPnt_x0 * -1
@@ -1037,7 +1037,7 @@ Partial Public Class TextWork
                     SiteXB = MyCal.AxisToUnitC(sThis_x0, sThis_y0, sThis_x1, sThis_y1).amtX
                     SiteYB = MyCal.AxisToUnitC(sThis_x0, sThis_y0, sThis_x1, sThis_y1).amtY
 
-                    strDstcName = ("道路中心線")
+                    strDstcName = "道路中心線"
 
                     If sPnt_x0 <= 0 And sPnt_y0 < 0 Then
                         sPnt_x0 = sPnt_x0 * -1
