@@ -285,8 +285,7 @@ Partial Public Class ModelWork
                         ' k is reused as the index into u0. The matched count from the first pass
                         ' is not read after the offset step.
                         k = 0
-                        ' Only u0(0) and u0(1) are read from LineIntSec. u0(2) and u0(3) keep
-                        ' earlier values.
+                        ' Only u0(0) and u0(1) are read from LineIntSec.
                         For Each vc In MyCal.LineIntSec(x1, y1, x7, y7, x5, y5, x6, y6)
                             u0(k) = vc
                             k += 1

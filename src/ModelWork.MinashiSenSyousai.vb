@@ -190,7 +190,7 @@ Subpass:
                         End If
 
                         ' stRoadCntr is filled in match order through AreaNum, not by segment
-                        ' index, and always takes the midpoint line whatever branch was chosen.
+                        ' index, and always takes stNewLine, whatever distance branch was chosen.
                         Hairetsu.stRoadCntr(AreaNum).stPoint.ptX = Hairetsu.stNewLine.stPoint.ptX
                         Hairetsu.stRoadCntr(AreaNum).stPoint.ptY = Hairetsu.stNewLine.stPoint.ptY
                         Hairetsu.stRoadCntr(AreaNum).enPoint.ptX = Hairetsu.stNewLine.enPoint.ptX

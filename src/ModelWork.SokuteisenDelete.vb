@@ -1,8 +1,8 @@
 Partial Public Class ModelWork
     ''' <summary>
-    ''' Removes the two offset lines, stLine5 and stLine10, of every centre-line segment whose
+    ''' Removes the two offset lines, stLine5 and stLine10, of every segment whose
     ''' dLoadWideM is greater than 1, and leaves both of their points at (0,0). Each neighbour that
-    ''' is kept (width 1 or less) is then moved to meet the removed segment's centre line in iLineM.
+    ''' is kept (width 1 or less) is then moved to meet the removed segment's boundary line in iLineM.
     ''' The previous neighbour has its end point moved, and the next neighbour has its start point
     ''' moved. The path is treated as closed: segment 0's previous is the last segment, and the last
     ''' segment's next is segment 0. stLine5, stLine10 and dLoadWideM are indexed by the same k as
@@ -15,7 +15,7 @@ Partial Public Class ModelWork
         Dim a(3) As Double
         Dim unitX, unitY As Double
         Dim Sw As Integer
-        ' tempCount is the last index of the centre line, not the number of segments. Every block
+        ' tempCount is the last index of iLineM, not the number of segments. Every block
         ' below indexes all four arrays with it.
         tempCount = UBound(Hairetsu.iLineM)
         For k = 0 To tempCount
@@ -54,7 +54,7 @@ Partial Public Class ModelWork
                 GBx = Hairetsu.iLineM(0).enPoint.ptX
                 GBy = Hairetsu.iLineM(0).enPoint.ptY
                 ' The limits are taken from the neighbour offset line being moved, not from the
-                ' centre line, so the allowed distance follows the direction in which that line is
+                ' boundary line, so the allowed distance follows the direction in which that line is
                 ' extended.
                 unitX = Math.Abs(VectortoUnit(AxistoVector(Ax, Ay, Bx, By)).X)
                 unitY = Math.Abs(VectortoUnit(AxistoVector(Ax, Ay, Bx, By)).Y)
@@ -312,7 +312,7 @@ Partial Public Class ModelWork
                 Hairetsu.stLine5(k).enPoint.ptX = 0
                 Hairetsu.stLine5(k).enPoint.ptY = 0
 
-                ' The previous neighbour's end point is moved to meet the centre line of segment
+                ' The previous neighbour's end point is moved to meet the boundary line of segment
                 ' k, not the offset line that was just cleared.
                 If Hairetsu.dLoadWideM(k - 1) <= 1 Then
                     Ax = Hairetsu.stLine5(k - 1).stPoint.ptX
@@ -370,7 +370,7 @@ Partial Public Class ModelWork
 
                 End If
 
-                ' The next neighbour's start point is moved to meet the same centre line
+                ' The next neighbour's start point is moved to meet the same boundary line
                 ' iLineM(k). The limit is measured from its start, A.
                 If Hairetsu.dLoadWideM(k + 1) <= 1 Then
                     Ax = Hairetsu.stLine5(k + 1).stPoint.ptX
@@ -615,7 +615,7 @@ Partial Public Class ModelWork
 
             End If
 
-            ' Segment 0's start is adjusted here against the last centre line, after the segment-0
+            ' Segment 0's start is adjusted here against the last boundary line, after the segment-0
             ' block has already run. If segment 0 is wide, it was cleared earlier and this check
             ' skips it.
             If Hairetsu.dLoadWideM(0) <= 1 Then
@@ -734,7 +734,7 @@ Partial Public Class ModelWork
 
             End If
 
-            ' The stLine10 wrap to segment 0: its start is moved to meet the last centre line,
+            ' The stLine10 wrap to segment 0: its start is moved to meet the last boundary line,
             ' iLineM(tempCount).
             If Hairetsu.dLoadWideM(0) <= 1 Then
                 Ax = Hairetsu.stLine10(0).stPoint.ptX

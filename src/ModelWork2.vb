@@ -195,7 +195,6 @@ Module ModelWork2
             enInPtX = Hairetsu.iLine(J - 1).enPoint.ptX
             enInPtY = Hairetsu.iLine(J - 1).enPoint.ptY
 
-            ' OofstDst is Single, so SetBckDst is rounded to about seven significant digits here.
             OofstDst = SetBckDst
 
             K = 0
@@ -377,8 +376,8 @@ Module ModelWork2
         'OfsLineの間の無である( x = time, y = time)点を埋める
         Dim KkMax As Integer
         ' Bubbles blank slots to the tail. Each pass moves the slot after a blank one forward by
-        ' one, and OfsMax - 1 passes are enough for any arrangement. Example: A, 0, 0, B becomes
-        ' A, B, 0, 0. Only the start point is checked to detect a blank.
+        ' one, over OfsMax - 1 passes. Example: A, 0, 0, B becomes A, B, 0, 0. Only the start
+        ' point is checked to detect a blank.
         OfsMax = UBound(OfsLine3)
         For K = 1 To OfsMax - 1
             KkMax = OfsMax - 1

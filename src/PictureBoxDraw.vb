@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Screen position = world / SclI - Mv, with world Y negated first so north is up. Mouse points in
-''' PntNm are kept in screen pixels and are re-mapped whenever SclI or Mv change.
+''' PntNm are kept in screen pixels and are re-mapped by SizeChng, ViewMoveX and ViewMoveY.
 ''' </summary>
 Public Class PictureBoxDraw
     'PictureBoxに描かれる図形の制御クラス

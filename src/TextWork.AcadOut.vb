@@ -4,8 +4,8 @@ Imports System.Windows.Forms
 
 Partial Public Class TextWork
     ''' <summary>
-    ''' Draws the fire-spread review into model space of the active document of an AutoCAD instance
-    ''' that is already running. It reads the module-level line arrays and flags, adds lines, arcs,
+    ''' Draws the measurement lines (EnshowFlg 0) or the fire-spread lines (EnshowFlg 1) into model
+    ''' space of the active document of an AutoCAD instance that is already running. It reads the module-level line arrays and flags, adds lines, arcs,
     ''' circles and rotated text at Z 0, and returns nothing. With no running instance, GetObject
     ''' raises an error before anything is drawn.
     ''' </summary>
@@ -799,7 +799,7 @@ Partial Public Class TextWork
                         textx = (rx + tx) / 2
                         texty = (ry + ty) / 2
 
-                        ' Same 4990 to 5010 probe as the HeisaFlg 1 block, but checked only
+                        ' Same 4990 to 5010 probe as the stLineM block, but checked only
                         ' against the two lines of stNewHassanM5(i), and with no minimum length on
                         ' the MM line.
                         dx = textx + MyCal.NormalVectorLC(MyCal.AxisToUnitC(rx, ry, tx, ty)).amtX * 4990
@@ -872,7 +872,7 @@ Partial Public Class TextWork
                             normX = MyCal.NormalVectorLC(MyCal.AxisToUnitC(textx, texty, twx, twy)).amtX
                             normY = MyCal.NormalVectorLC(MyCal.AxisToUnitC(textx, texty, twx, twy)).amtY
 
-                            ' Same flip and shift rules as for the HeisaFlg 1 labels.
+                            ' Same flip and shift rules as for the stLineM labels.
                             If HenA <= 0 And HenO < 0 Then
                                 HenA = HenA * (-1)
                                 HenO = HenO * (-1)
@@ -2337,8 +2337,7 @@ Partial Public Class TextWork
             End If
         End If
 
-        ' EnshowFlg 1 draws the E and ER sets, their corner arcs, labels and marks. None of the
-        ' offset, deemed or label passes above run in this mode.
+        ' EnshowFlg 1 draws the E and ER sets, their corner arcs, labels and marks.
         If EnshowFlg = 1 Then
             ' At least two entries are needed before a set is drawn; a single entry is skipped
             ' like Nothing.

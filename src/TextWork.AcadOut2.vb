@@ -10,7 +10,7 @@ Partial Public Class TextWork
     ''' Draws every enabled overlay into the model space of an AutoCAD instance that is already
     ''' running. The wall-setback block (SetbackFlg = 1) and the neighbour-range block (KinrinFlg =
     ''' 1) exclude each other. Road widths, road centre lines, site area and boundary labels then
-    ''' follow independently, each behind its own flag. Geometry is read from arrays at class level.
+    ''' follow independently, each behind its own flag. Geometry is read from the Hairetsu arrays.
     ''' In the stepped setback mode this method also writes SetBckDst.
     ''' </summary>
     Public Sub AcadOut2()
@@ -133,7 +133,7 @@ Partial Public Class TextWork
                         If bRikauLineWrite = True Or SetBckMode = 2 Then
 
                             If XsTn1 = 0 And YsTn1 = 0 And XeTn1 = 0 And YeTn1 = 0 Then GoTo CopyDstncSt
-                            ' Segments of 2000 units or less get no label here, then fall through
+                            ' Segments shorter than 2000 units get no label here, then fall through
                             ' to CopyDstncSt, whose dimension needs a length above 2000.
                             If Math.Sqrt((XeTn1 - XsTn1) ^ 2 + (YeTn1 - YsTn1) ^ 2) < 2000 Then GoTo CopyDstncSt
 

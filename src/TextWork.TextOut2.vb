@@ -375,8 +375,8 @@ Partial Public Class TextWork
                 ' Repeated setback. The distance grows by StbckRptDst on each pass until one of
                 ' these occurs: OffSqr is 0, the summed area exceeds AreaSum, the area grows
                 ' compared with the previous pass, or 1000 passes run. The pass that stops the
-                ' loop draws nothing. With StbckRptDst of 0 the area never changes, so only the
-                ' 1000-pass cap ends the loop.
+                ' loop draws nothing. With StbckRptDst of 0 the area never changes, so the
+                ' area-growth check never ends the loop.
                 Do While LoopOFF = 0 And LoopCnt < 1000
                     SetBckDst = SetBckDst + StbckRptDst
                     ' SqareSum, OffSqr and lnLstSum are read after this call on each pass, so they
