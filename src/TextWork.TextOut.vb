@@ -29,9 +29,9 @@ Partial Public Class TextWork
         Dim Flg As Integer, JudgeHit As Integer, JudgeHit2 As Integer, KouzouUmu As Integer
         Dim divNum As Double
 
-        Dim PIE As Double
+        Dim PI As Double
 
-        PIE = Math.Atan(1) * 4
+        PI = Math.Atan(1) * 4
 
         '削除処理
         s = UBound(sArrayJ)
@@ -843,7 +843,7 @@ Partial Public Class TextWork
         If EnshowFlg = 0 Then
 
             ' Same π value as at the top; recomputing it changes nothing.
-            PIE = Math.Atan(1) * 4
+            PI = Math.Atan(1) * 4
 
             '５ｍ火災見立て線
             Radius = 5000
@@ -872,24 +872,24 @@ Partial Public Class TextWork
                     ' example, (-1, -1) gives π/4 - π = -3π/4, which is -135°.
                     If Math.Abs(ax1 - dx1) < 0.1 Then
                         If ay1 > dy1 Then
-                            Kakudo1 = PIE * 0.5
+                            Kakudo1 = PI * 0.5
                         ElseIf ay1 < dy1 Then
-                            Kakudo1 = PIE * (-0.5)
+                            Kakudo1 = PI * (-0.5)
                         End If
                     ElseIf Math.Abs(ay1 - dy1) < 0.1 Then
                         If ax1 > dx1 Then
                             Kakudo1 = 0
                         ElseIf ax1 < dx1 Then
-                            Kakudo1 = PIE
+                            Kakudo1 = PI
                         End If
                     Else
                         Kakudo1 = Math.Abs(Math.Atan((ay1 - dy1) / (ax1 - dx1)))
                         If ax1 - dx1 < 0 And ay1 - dy1 >= 0 Then
-                            Kakudo1 = PIE - Kakudo1
+                            Kakudo1 = PI - Kakudo1
                         ElseIf ax1 - dx1 >= 0 And ay1 - dy1 < 0 Then
                             Kakudo1 *= -1
                         ElseIf ax1 - dx1 < 0 And ay1 - dy1 < 0 Then
-                            Kakudo1 -= PIE
+                            Kakudo1 -= PI
                         End If
                     End If
 
@@ -897,24 +897,24 @@ Partial Public Class TextWork
                     ' from the same corner.
                     If Math.Abs(ax2 - dx1) < 0.1 Then
                         If ay2 > dy1 Then
-                            Kakudo2 = PIE * 0.5
+                            Kakudo2 = PI * 0.5
                         ElseIf ay2 < dy1 Then
-                            Kakudo2 = PIE * (-0.5)
+                            Kakudo2 = PI * (-0.5)
                         End If
                     ElseIf Math.Abs(ay2 - dy1) < 0.1 Then
                         If ax2 > dx1 Then
                             Kakudo2 = 0
                         ElseIf ax2 < dx1 Then
-                            Kakudo2 = PIE
+                            Kakudo2 = PI
                         End If
                     Else
                         Kakudo2 = Math.Abs(Math.Atan((ay2 - dy1) / (ax2 - dx1)))
                         If ax2 - dx1 < 0 And ay2 - dy1 >= 0 Then
-                            Kakudo2 = PIE - Kakudo2
+                            Kakudo2 = PI - Kakudo2
                         ElseIf ax2 - dx1 >= 0 And ay2 - dy1 < 0 Then
                             Kakudo2 *= -1
                         ElseIf ax2 - dx1 < 0 And ay2 - dy1 < 0 Then
-                            Kakudo2 -= PIE
+                            Kakudo2 -= PI
                         End If
                     End If
 
@@ -944,47 +944,47 @@ Partial Public Class TextWork
             Else
                 If Math.Abs(ax1 - dx1) < 0.1 Then
                     If ay1 > dy1 Then
-                        Kakudo1 = PIE * 0.5
+                        Kakudo1 = PI * 0.5
                     ElseIf ay1 < dy1 Then
-                        Kakudo1 = PIE * (-0.5)
+                        Kakudo1 = PI * (-0.5)
                     End If
                 ElseIf Math.Abs(ay1 - dy1) < 0.1 Then
                     If ax1 > dx1 Then
                         Kakudo1 = 0
                     ElseIf ax1 < dx1 Then
-                        Kakudo1 = PIE
+                        Kakudo1 = PI
                     End If
                 Else
                     Kakudo1 = Math.Abs(Math.Atan((ay1 - dy1) / (ax1 - dx1)))
                     If ax1 - dx1 < 0 And ay1 - dy1 >= 0 Then
-                        Kakudo1 = PIE - Kakudo1
+                        Kakudo1 = PI - Kakudo1
                     ElseIf ax1 - dx1 >= 0 And ay1 - dy1 < 0 Then
                         Kakudo1 *= -1
                     ElseIf ax1 - dx1 < 0 And ay1 - dy1 < 0 Then
-                        Kakudo1 -= PIE
+                        Kakudo1 -= PI
                     End If
                 End If
 
                 If Math.Abs(ax2 - dx1) < 0.1 Then
                     If ay2 > dy1 Then
-                        Kakudo2 = PIE * 0.5
+                        Kakudo2 = PI * 0.5
                     ElseIf ay2 < dy1 Then
-                        Kakudo2 = PIE * (-0.5)
+                        Kakudo2 = PI * (-0.5)
                     End If
                 ElseIf Math.Abs(ay2 - dy1) < 0.1 Then
                     If ax2 > dx1 Then
                         Kakudo2 = 0
                     ElseIf ax2 < dx1 Then
-                        Kakudo2 = PIE
+                        Kakudo2 = PI
                     End If
                 Else
                     Kakudo2 = Math.Abs(Math.Atan((ay2 - dy1) / (ax2 - dx1)))
                     If ax2 - dx1 < 0 And ay2 - dy1 >= 0 Then
-                        Kakudo2 = PIE - Kakudo2
+                        Kakudo2 = PI - Kakudo2
                     ElseIf ax2 - dx1 >= 0 And ay2 - dy1 < 0 Then
                         Kakudo2 *= -1
                     ElseIf ax2 - dx1 < 0 And ay2 - dy1 < 0 Then
-                        Kakudo2 -= PIE
+                        Kakudo2 -= PI
                     End If
                 End If
 
@@ -1020,47 +1020,47 @@ Partial Public Class TextWork
                 Else
                     If Math.Abs(ax1 - dx1) < 0.1 Then
                         If ay1 > dy1 Then
-                            Kakudo1 = PIE * 0.5
+                            Kakudo1 = PI * 0.5
                         ElseIf ay1 < dy1 Then
-                            Kakudo1 = PIE * (-0.5)
+                            Kakudo1 = PI * (-0.5)
                         End If
                     ElseIf Math.Abs(ay1 - dy1) < 0.1 Then
                         If ax1 > dx1 Then
                             Kakudo1 = 0
                         ElseIf ax1 < dx1 Then
-                            Kakudo1 = PIE
+                            Kakudo1 = PI
                         End If
                     Else
                         Kakudo1 = Math.Abs(Math.Atan((ay1 - dy1) / (ax1 - dx1)))
                         If ax1 - dx1 < 0 And ay1 - dy1 >= 0 Then
-                            Kakudo1 = PIE - Kakudo1
+                            Kakudo1 = PI - Kakudo1
                         ElseIf ax1 - dx1 >= 0 And ay1 - dy1 < 0 Then
                             Kakudo1 *= -1
                         ElseIf ax1 - dx1 < 0 And ay1 - dy1 < 0 Then
-                            Kakudo1 -= PIE
+                            Kakudo1 -= PI
                         End If
                     End If
 
                     If Math.Abs(ax2 - dx1) < 0.1 Then
                         If ay2 > dy1 Then
-                            Kakudo2 = PIE * 0.5
+                            Kakudo2 = PI * 0.5
                         ElseIf ay2 < dy1 Then
-                            Kakudo2 = PIE * (-0.5)
+                            Kakudo2 = PI * (-0.5)
                         End If
                     ElseIf Math.Abs(ay2 - dy1) < 0.1 Then
                         If ax2 > dx1 Then
                             Kakudo2 = 0
                         ElseIf ax2 < dx1 Then
-                            Kakudo2 = PIE
+                            Kakudo2 = PI
                         End If
                     Else
                         Kakudo2 = Math.Abs(Math.Atan((ay2 - dy1) / (ax2 - dx1)))
                         If ax2 - dx1 < 0 And ay2 - dy1 >= 0 Then
-                            Kakudo2 = PIE - Kakudo2
+                            Kakudo2 = PI - Kakudo2
                         ElseIf ax2 - dx1 >= 0 And ay2 - dy1 < 0 Then
                             Kakudo2 *= -1
                         ElseIf ax2 - dx1 < 0 And ay2 - dy1 < 0 Then
-                            Kakudo2 -= PIE
+                            Kakudo2 -= PI
                         End If
                     End If
 
@@ -1083,47 +1083,47 @@ Partial Public Class TextWork
             Else
                 If Math.Abs(ax1 - dx1) < 0.1 Then
                     If ay1 > dy1 Then
-                        Kakudo1 = PIE * 0.5
+                        Kakudo1 = PI * 0.5
                     ElseIf ay1 < dy1 Then
-                        Kakudo1 = PIE * (-0.5)
+                        Kakudo1 = PI * (-0.5)
                     End If
                 ElseIf Math.Abs(ay1 - dy1) < 0.1 Then
                     If ax1 > dx1 Then
                         Kakudo1 = 0
                     ElseIf ax1 < dx1 Then
-                        Kakudo1 = PIE
+                        Kakudo1 = PI
                     End If
                 Else
                     Kakudo1 = Math.Abs(Math.Atan((ay1 - dy1) / (ax1 - dx1)))
                     If ax1 - dx1 < 0 And ay1 - dy1 >= 0 Then
-                        Kakudo1 = PIE - Kakudo1
+                        Kakudo1 = PI - Kakudo1
                     ElseIf ax1 - dx1 >= 0 And ay1 - dy1 < 0 Then
                         Kakudo1 *= -1
                     ElseIf ax1 - dx1 < 0 And ay1 - dy1 < 0 Then
-                        Kakudo1 -= PIE
+                        Kakudo1 -= PI
                     End If
                 End If
 
                 If Math.Abs(ax2 - dx1) < 0.1 Then
                     If ay2 > dy1 Then
-                        Kakudo2 = PIE * 0.5
+                        Kakudo2 = PI * 0.5
                     ElseIf ay2 < dy1 Then
-                        Kakudo2 = PIE * (-0.5)
+                        Kakudo2 = PI * (-0.5)
                     End If
                 ElseIf Math.Abs(ay2 - dy1) < 0.1 Then
                     If ax2 > dx1 Then
                         Kakudo2 = 0
                     ElseIf ax2 < dx1 Then
-                        Kakudo2 = PIE
+                        Kakudo2 = PI
                     End If
                 Else
                     Kakudo2 = Math.Abs(Math.Atan((ay2 - dy1) / (ax2 - dx1)))
                     If ax2 - dx1 < 0 And ay2 - dy1 >= 0 Then
-                        Kakudo2 = PIE - Kakudo2
+                        Kakudo2 = PI - Kakudo2
                     ElseIf ax2 - dx1 >= 0 And ay2 - dy1 < 0 Then
                         Kakudo2 *= -1
                     ElseIf ax2 - dx1 < 0 And ay2 - dy1 < 0 Then
-                        Kakudo2 -= PIE
+                        Kakudo2 -= PI
                     End If
                 End If
 
@@ -1757,7 +1757,7 @@ Partial Public Class TextWork
                 End If
             End If
 
-            PIE = Math.Atan(1) * 4
+            PI = Math.Atan(1) * 4
             '３ｍ見立て２階
             If stLineE3 Is Nothing = False Then
                 If UBound(stLineE3) >= 1 Then
@@ -1825,24 +1825,24 @@ Partial Public Class TextWork
                                 Continue For
                             ElseIf Math.Abs(ax1 - dx1) < 0.1 Then
                                 If ay1 > dy1 Then
-                                    Kakudo1 = PIE * 0.5
+                                    Kakudo1 = PI * 0.5
                                 ElseIf ay1 < dy1 Then
-                                    Kakudo1 = PIE * (-0.5)
+                                    Kakudo1 = PI * (-0.5)
                                 End If
                             ElseIf Math.Abs(ay1 - dy1) < 0.1 Then
                                 If ax1 > dx1 Then
                                     Kakudo1 = 0
                                 ElseIf ax1 < dx1 Then
-                                    Kakudo1 = PIE
+                                    Kakudo1 = PI
                                 End If
                             Else
                                 Kakudo1 = Math.Abs(Math.Atan((ay1 - dy1) / (ax1 - dx1)))
                                 If ax1 - dx1 < 0 And ay1 - dy1 >= 0 Then
-                                    Kakudo1 = PIE - Kakudo1
+                                    Kakudo1 = PI - Kakudo1
                                 ElseIf ax1 - dx1 >= 0 And ay1 - dy1 < 0 Then
                                     Kakudo1 *= -1
                                 ElseIf ax1 - dx1 < 0 And ay1 - dy1 < 0 Then
-                                    Kakudo1 -= PIE
+                                    Kakudo1 -= PI
                                 End If
                             End If
 
@@ -1852,46 +1852,46 @@ Partial Public Class TextWork
                             If (Math.Abs(ax2 - dx1) < 0.0001 And Math.Abs(ay2 - dy1) < 0.0001) Then
                                 If Math.Abs(bx1 - dx1) < 0.1 Then
                                     If by1 > dy1 Then
-                                        Kakudo2 = PIE * 0.5
+                                        Kakudo2 = PI * 0.5
                                     ElseIf by1 < dy1 Then
-                                        Kakudo2 = PIE * (-0.5)
+                                        Kakudo2 = PI * (-0.5)
                                     End If
                                 ElseIf Math.Abs(by1 - dy1) < 0.1 Then
                                     If bx1 > dx1 Then
                                         Kakudo2 = 0
                                     ElseIf bx1 < dx1 Then
-                                        Kakudo2 = PIE
+                                        Kakudo2 = PI
                                     End If
                                 Else
                                     Kakudo2 = Math.Abs(Math.Atan((by1 - dy1) / (bx1 - dx1)))
                                     If bx1 - dx1 < 0 And by1 - dy1 >= 0 Then
-                                        Kakudo2 = PIE - Kakudo2
+                                        Kakudo2 = PI - Kakudo2
                                     ElseIf bx1 - dx1 >= 0 And by1 - dy1 < 0 Then
                                         Kakudo2 *= -1
                                     ElseIf bx1 - dx1 < 0 And by1 - dy1 < 0 Then
-                                        Kakudo2 -= PIE
+                                        Kakudo2 -= PI
                                     End If
                                 End If
                             ElseIf Math.Abs(ax2 - dx1) < 0.1 Then
                                 If ay2 > dy1 Then
-                                    Kakudo2 = PIE * 0.5
+                                    Kakudo2 = PI * 0.5
                                 ElseIf ay2 < dy1 Then
-                                    Kakudo2 = PIE * (-0.5)
+                                    Kakudo2 = PI * (-0.5)
                                 End If
                             ElseIf Math.Abs(ay2 - dy1) < 0.1 Then
                                 If ax2 > dx1 Then
                                     Kakudo2 = 0
                                 ElseIf ax2 < dx1 Then
-                                    Kakudo2 = PIE
+                                    Kakudo2 = PI
                                 End If
                             Else
                                 Kakudo2 = Math.Abs(Math.Atan((ay2 - dy1) / (ax2 - dx1)))
                                 If ax2 - dx1 < 0 And ay2 - dy1 >= 0 Then
-                                    Kakudo2 = PIE - Kakudo2
+                                    Kakudo2 = PI - Kakudo2
                                 ElseIf ax2 - dx1 >= 0 And ay2 - dy1 < 0 Then
                                     Kakudo2 *= -1
                                 ElseIf ax2 - dx1 < 0 And ay2 - dy1 < 0 Then
-                                    Kakudo2 -= PIE
+                                    Kakudo2 -= PI
                                 End If
                             End If
 
@@ -1970,70 +1970,70 @@ Partial Public Class TextWork
                                 Continue For
                             ElseIf Math.Abs(ax1 - dx1) < 0.1 Then
                                 If ay1 > dy1 Then
-                                    Kakudo1 = PIE * 0.5
+                                    Kakudo1 = PI * 0.5
                                 ElseIf ay1 < dy1 Then
-                                    Kakudo1 = PIE * (-0.5)
+                                    Kakudo1 = PI * (-0.5)
                                 End If
                             ElseIf Math.Abs(ay1 - dy1) < 0.1 Then
                                 If ax1 > dx1 Then
                                     Kakudo1 = 0
                                 ElseIf ax1 < dx1 Then
-                                    Kakudo1 = PIE
+                                    Kakudo1 = PI
                                 End If
                             Else
                                 Kakudo1 = Math.Abs(Math.Atan((ay1 - dy1) / (ax1 - dx1)))
                                 If ax1 - dx1 < 0 And ay1 - dy1 >= 0 Then
-                                    Kakudo1 = PIE - Kakudo1
+                                    Kakudo1 = PI - Kakudo1
                                 ElseIf ax1 - dx1 >= 0 And ay1 - dy1 < 0 Then
                                     Kakudo1 *= -1
                                 ElseIf ax1 - dx1 < 0 And ay1 - dy1 < 0 Then
-                                    Kakudo1 -= PIE
+                                    Kakudo1 -= PI
                                 End If
                             End If
 
                             If (Math.Abs(ax2 - dx1) < 0.0001 And Math.Abs(ay2 - dy1) < 0.0001) Then
                                 If Math.Abs(bx1 - dx1) < 0.1 Then
                                     If by1 > dy1 Then
-                                        Kakudo2 = PIE * 0.5
+                                        Kakudo2 = PI * 0.5
                                     ElseIf by1 < dy1 Then
-                                        Kakudo2 = PIE * (-0.5)
+                                        Kakudo2 = PI * (-0.5)
                                     End If
                                 ElseIf Math.Abs(by1 - dy1) < 0.1 Then
                                     If bx1 > dx1 Then
                                         Kakudo2 = 0
                                     ElseIf bx1 < dx1 Then
-                                        Kakudo2 = PIE
+                                        Kakudo2 = PI
                                     End If
                                 Else
                                     Kakudo2 = Math.Abs(Math.Atan((by1 - dy1) / (bx1 - dx1)))
                                     If bx1 - dx1 < 0 And by1 - dy1 >= 0 Then
-                                        Kakudo2 = PIE - Kakudo2
+                                        Kakudo2 = PI - Kakudo2
                                     ElseIf bx1 - dx1 >= 0 And by1 - dy1 < 0 Then
                                         Kakudo2 *= -1
                                     ElseIf bx1 - dx1 < 0 And by1 - dy1 < 0 Then
-                                        Kakudo2 -= PIE
+                                        Kakudo2 -= PI
                                     End If
                                 End If
                             ElseIf Math.Abs(ax2 - dx1) < 0.1 Then
                                 If ay2 > dy1 Then
-                                    Kakudo2 = PIE * 0.5
+                                    Kakudo2 = PI * 0.5
                                 ElseIf ay2 < dy1 Then
-                                    Kakudo2 = PIE * (-0.5)
+                                    Kakudo2 = PI * (-0.5)
                                 End If
                             ElseIf Math.Abs(ay2 - dy1) < 0.1 Then
                                 If ax2 > dx1 Then
                                     Kakudo2 = 0
                                 ElseIf ax2 < dx1 Then
-                                    Kakudo2 = PIE
+                                    Kakudo2 = PI
                                 End If
                             Else
                                 Kakudo2 = Math.Abs(Math.Atan((ay2 - dy1) / (ax2 - dx1)))
                                 If ax2 - dx1 < 0 And ay2 - dy1 >= 0 Then
-                                    Kakudo2 = PIE - Kakudo2
+                                    Kakudo2 = PI - Kakudo2
                                 ElseIf ax2 - dx1 >= 0 And ay2 - dy1 < 0 Then
                                     Kakudo2 *= -1
                                 ElseIf ax2 - dx1 < 0 And ay2 - dy1 < 0 Then
-                                    Kakudo2 -= PIE
+                                    Kakudo2 -= PI
                                 End If
                             End If
 

@@ -22,9 +22,7 @@ Partial Public Class TextWork
         Dim sPnt_x0 As Double, sPnt_y0 As Double, sPnt_x1 As Double, sPnt_y1 As Double, sPnt1 As Double
         Dim strDstcName As String
         Dim SiteXB As Double, SiteYB As Double
-        ' Rad holds π (Atan(1) = π/4), not a degree factor. The angle code below uses it as a half
-        ' turn.
-        Dim Rad As Double = Math.Atan(1) * 4
+        Dim PI As Double = Math.Atan(1) * 4
         Dim Rad1 As Double, Rad2 As Double
         Dim dmySngl As Double, dX As Double, dY As Double
         Dim dX1 As Double, dY1 As Double
@@ -730,49 +728,49 @@ Partial Public Class TextWork
                     ' π/4 = 135°, and (-1, -1) gives π/4 - π = -135°.
                     If Math.Abs(my_x0 - my_xT) < 0.1 Then
                         If my_y0 > my_yT Then
-                            Rad1 = Rad * 0.5
+                            Rad1 = PI * 0.5
                         ElseIf my_y0 < my_yT Then
-                            Rad1 = Rad * -0.5
+                            Rad1 = PI * -0.5
                         End If
                     ElseIf Math.Abs(my_y0 - my_yT) < 0.1 Then
                         If my_x0 > my_xT Then
-                            Rad1 = Rad * 0
+                            Rad1 = PI * 0
                         ElseIf my_x0 < my_xT Then
-                            Rad1 = Rad * 1
+                            Rad1 = PI * 1
                         End If
                     Else
                         ' The division is safe here because both branches above caught any
                         ' difference under 0.1.
                         Rad1 = Math.Abs(Math.Atan((my_y0 - my_yT) / (my_x0 - my_xT)))
                         If my_x0 - my_xT < 0 And my_y0 - my_yT >= 0 Then
-                            Rad1 = Rad - Rad1
+                            Rad1 = PI - Rad1
                         ElseIf my_x0 - my_xT >= 0 And my_y0 - my_yT < 0 Then
                             Rad1 = Rad1 * -1
                         ElseIf my_x0 - my_xT < 0 And my_y0 - my_yT < 0 Then
-                            Rad1 = Rad1 - Rad
+                            Rad1 = Rad1 - PI
                         End If
                     End If
                     If Math.Abs(my_x1 - my_xT) < 0.1 Then
                         If my_y1 > my_yT Then
-                            Rad2 = Rad * 0.5
+                            Rad2 = PI * 0.5
                         ElseIf my_y1 < my_yT Then
-                            Rad2 = Rad * -0.5
+                            Rad2 = PI * -0.5
                         End If
                     ElseIf Math.Abs(my_y1 - my_yT) < 0.1 Then
                         If my_x1 > my_xT Then
-                            Rad2 = Rad * 0
+                            Rad2 = PI * 0
                         ElseIf my_x1 < my_xT Then
-                            Rad2 = Rad * 1
+                            Rad2 = PI * 1
                         End If
 
                     Else
                         Rad2 = Math.Abs(Math.Atan((my_y1 - my_yT) / (my_x1 - my_xT)))
                         If my_x1 - my_xT < 0 And my_y1 - my_yT >= 0 Then
-                            Rad2 = Rad - Rad2
+                            Rad2 = PI - Rad2
                         ElseIf my_x1 - my_xT >= 0 And my_y1 - my_yT < 0 Then
                             Rad2 = Rad2 * -1
                         ElseIf my_x1 - my_xT < 0 And my_y1 - my_yT < 0 Then
-                            Rad2 = Rad2 - Rad
+                            Rad2 = Rad2 - PI
                         End If
 
                     End If
@@ -793,9 +791,9 @@ Partial Public Class TextWork
                             ' the wrap across ±π. For example, Rad2 = 170° (2.967) and Rad1 =
                             ' -170° (-2.967) give |-2.967 + 6.283 - 2.967| = 0.349, a 20° sweep
                             ' instead of 340°.
-                            tmpDbl = Math.Abs(Rad1 + Rad * 2 - (Rad2 + Rad * 2))
+                            tmpDbl = Math.Abs(Rad1 + PI * 2 - (Rad2 + PI * 2))
                         ElseIf Rad1 < 0 Then
-                            tmpDbl = Math.Abs(Rad1 + Rad * 2 - Rad2)
+                            tmpDbl = Math.Abs(Rad1 + PI * 2 - Rad2)
                         Else
                             tmpDbl = Math.Abs(Rad1 - Rad2)
                         End If
@@ -840,47 +838,47 @@ Partial Public Class TextWork
 
                 If Math.Abs(my_x0 - my_xT) < 0.1 Then
                     If my_y0 > my_yT Then
-                        Rad1 = Rad * 0.5
+                        Rad1 = PI * 0.5
                     ElseIf my_y0 < my_yT Then
-                        Rad1 = Rad * -0.5
+                        Rad1 = PI * -0.5
                     End If
                 ElseIf Math.Abs(my_y0 - my_yT) < 0.1 Then
                     If my_x0 > my_xT Then
-                        Rad1 = Rad * 0
+                        Rad1 = PI * 0
                     ElseIf my_x0 < my_xT Then
-                        Rad1 = Rad * 1
+                        Rad1 = PI * 1
                     End If
                 Else
                     Rad1 = Math.Abs(Math.Atan((my_y0 - my_yT) / (my_x0 - my_xT)))
                     If my_x0 - my_xT < 0 And my_y0 - my_yT >= 0 Then
-                        Rad1 = Rad - Rad1
+                        Rad1 = PI - Rad1
                     ElseIf my_x0 - my_xT >= 0 And my_y0 - my_yT < 0 Then
                         Rad1 = Rad1 * -1
                     ElseIf my_x0 - my_xT < 0 And my_y0 - my_yT < 0 Then
-                        Rad1 = Rad1 - Rad
+                        Rad1 = Rad1 - PI
                     End If
                 End If
                 If Math.Abs(my_x1 - my_xT) < 0.1 Then
                     If my_y1 > my_yT Then
-                        Rad2 = Rad * 0.5
+                        Rad2 = PI * 0.5
                     ElseIf my_y1 < my_yT Then
-                        Rad2 = Rad * -0.5
+                        Rad2 = PI * -0.5
                     End If
                 ElseIf Math.Abs(my_y1 - my_yT) < 0.1 Then
                     If my_x1 > my_xT Then
-                        Rad2 = Rad * 0
+                        Rad2 = PI * 0
                     ElseIf my_x1 < my_xT Then
-                        Rad2 = Rad * 1
+                        Rad2 = PI * 1
                     End If
 
                 Else
                     Rad2 = Math.Abs(Math.Atan((my_y1 - my_yT) / (my_x1 - my_xT)))
                     If my_x1 - my_xT < 0 And my_y1 - my_yT >= 0 Then
-                        Rad2 = Rad - Rad2
+                        Rad2 = PI - Rad2
                     ElseIf my_x1 - my_xT >= 0 And my_y1 - my_yT < 0 Then
                         Rad2 = Rad2 * -1
                     ElseIf my_x1 - my_xT < 0 And my_y1 - my_yT < 0 Then
-                        Rad2 = Rad2 - Rad
+                        Rad2 = Rad2 - PI
                     End If
 
                 End If
@@ -895,9 +893,9 @@ Partial Public Class TextWork
                     '円弧の角度調整処理
 
                     If Rad1 < 0 And Rad2 < 0 Then
-                        tmpDbl = Math.Abs(Rad1 + Rad * 2 - (Rad2 + Rad * 2))
+                        tmpDbl = Math.Abs(Rad1 + PI * 2 - (Rad2 + PI * 2))
                     ElseIf Rad1 < 0 Then
-                        tmpDbl = Math.Abs(Rad1 + Rad * 2 - Rad2)
+                        tmpDbl = Math.Abs(Rad1 + PI * 2 - Rad2)
                     Else
                         tmpDbl = Math.Abs(Rad1 - Rad2)
                     End If
